@@ -1,0 +1,8 @@
+using System.Runtime.InteropServices;
+
+// opaque 552 byte block shared with the native side
+[StructLayout(LayoutKind.Sequential, Size = 552)]
+public struct solrevo_WcfCallbackStruct
+{
+    private long m_data;
+}
