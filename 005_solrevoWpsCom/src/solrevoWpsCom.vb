@@ -270,9 +270,9 @@ Public Class WpsConnector
         t1 = 0
         Dim anzahl As Integer = 0
         Try
-            ' GetActiveObject throws when no object is registered under this ProgID, and the Catch
+            ' CreateObject throws when no instance answers to this ProgID, and the Catch
             ' then marks this instance as absent.
-            m_IfCom1 = Marshal.GetActiveObject("DortetorSolrevo.Application1")
+            m_IfCom1 = CreateObject("DortetorSolrevo.Application1")
 
             ' m_IfCom must point at this instance before DrwPath runs, because DoCommand always
             ' calls through m_IfCom.
@@ -286,7 +286,7 @@ Public Class WpsConnector
         End Try
 
         Try
-            m_IfCom2 = Marshal.GetActiveObject("DortetorSolrevo.Application2")
+            m_IfCom2 = CreateObject("DortetorSolrevo.Application2")
             m_IfCom = m_IfCom2
             ts2 = DrwPath()
             t3 = 1
@@ -295,7 +295,7 @@ Public Class WpsConnector
         End Try
 
         Try
-            m_IfCom3 = Marshal.GetActiveObject("DortetorSolrevo.Application3")
+            m_IfCom3 = CreateObject("DortetorSolrevo.Application3")
             m_IfCom = m_IfCom3
             ts3 = DrwPath()
             t1 = 1

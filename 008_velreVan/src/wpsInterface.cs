@@ -46,7 +46,7 @@ namespace velreVan
         /// callbacks and replaces the COM callback object.
         /// </summary>
         private static wpsInterface mInstance = null;
-        private static wps wps;
+        private static WpsConnector wps;
 
         private static solrevoPointFunc m_PointFuncRef = null;
         private static solrevoResetFunc m_ResetFuncRef = null;
@@ -72,7 +72,7 @@ namespace velreVan
             // Every facade method goes through this one object and its single m_data buffer. Each
             // call overwrites the input fields and reads its result back from the same buffer, so
             // calls must not overlap or interleave.
-            wps = new wps();
+            wps = new WpsConnector();
             // If Init fails, every public method returns at once with its fallback value (-1, 0,
             // an empty string or a zero point) and never touches m_data.
             m_initOK = wps.Init();
@@ -128,11 +128,11 @@ namespace velreVan
             wps.m_data.prognr = 0;
             wps.m_data.action = 954;
             wps.m_data.anzStr = 2;
-            wps.m_data.s1 = prog;
-            wps.m_data.s2 = command;
+            wps.m_data.StringValue1 = prog;
+            wps.m_data.StringValue2 = command;
             wps.DoCommand();
             // The host's result comes back in i1, not from the DoCommand return value.
-            return (wps.m_data.i1);
+            return (wps.m_data.IntValue1);
         }
         //
         // Optionaler Callback nach jedem WPS Kommando setzen
@@ -163,9 +163,9 @@ namespace velreVan
             wps.m_data.action = 329;
             wps.m_data.anzStr = 1;
             // Unlike StartGetPoint, i2 is 1 here, and i1 is always 1.
-            wps.m_data.i1 = 1;
-            wps.m_data.i2 = 1;
-            wps.m_data.s1 = message;
+            wps.m_data.IntValue1 = 1;
+            wps.m_data.IntValue2 = 1;
+            wps.m_data.StringValue1 = message;
             wps.DoCommand();
         }
         //
@@ -195,13 +195,13 @@ namespace velreVan
             // firstpoint is sent as i1 = 1 or 0.
             if (firstpoint)
             {
-                wps.m_data.i1 = 1;
+                wps.m_data.IntValue1 = 1;
             } else
             {
-                wps.m_data.i1 = 0;
+                wps.m_data.IntValue1 = 0;
             }
-            wps.m_data.i2 = 0;
-            wps.m_data.s1 = message;
+            wps.m_data.IntValue2 = 0;
+            wps.m_data.StringValue1 = message;
             wps.DoCommand();
         }
         //
@@ -252,16 +252,16 @@ namespace velreVan
                 wps.m_data.action = 312;
                 wps.m_data.anzStr = 0;
                 // d1..d3 carry the input point and come back overwritten with the result point.
-                wps.m_data.d1 = p1.x;
-                wps.m_data.d2 = p1.y;
-                wps.m_data.d3 = p1.z;
-                wps.m_data.d4 = win;
-                wps.m_data.d5 = abst;
+                wps.m_data.DoubleValue1 = p1.x;
+                wps.m_data.DoubleValue2 = p1.y;
+                wps.m_data.DoubleValue3 = p1.z;
+                wps.m_data.DoubleValue4 = win;
+                wps.m_data.DoubleValue5 = abst;
                 wps.DoCommand();
                 // The result is read back from the same d1..d3 slots that held the input.
-                p2.x = wps.m_data.d1;
-                p2.y = wps.m_data.d2;
-                p2.z = wps.m_data.d3;
+                p2.x = wps.m_data.DoubleValue1;
+                p2.y = wps.m_data.DoubleValue2;
+                p2.z = wps.m_data.DoubleValue3;
                 return (p2);
             }
             public Double Distance(wpsPoint p1, wpsPoint p2, Boolean dist3D)
@@ -276,21 +276,21 @@ namespace velreVan
                 // With dist3D true, i1 = 1 and z takes part. Otherwise i1 = 0.
                 if (dist3D)
                 {
-                    wps.m_data.i1 = 1;
+                    wps.m_data.IntValue1 = 1;
                 } else
                 {
-                    wps.m_data.i1 = 0;
+                    wps.m_data.IntValue1 = 0;
                 }
-                wps.m_data.d1 = p1.x;
-                wps.m_data.d2 = p1.y;
-                wps.m_data.d3 = p1.z;
-                wps.m_data.d4 = p2.x;
-                wps.m_data.d5 = p2.y;
-                wps.m_data.d6 = p2.z;
+                wps.m_data.DoubleValue1 = p1.x;
+                wps.m_data.DoubleValue2 = p1.y;
+                wps.m_data.DoubleValue3 = p1.z;
+                wps.m_data.DoubleValue4 = p2.x;
+                wps.m_data.DoubleValue5 = p2.y;
+                wps.m_data.DoubleValue6 = p2.z;
                 wps.DoCommand();
                 // When init fails this returns 0, the same as the distance between two equal
                 // points.
-                return (wps.m_data.d1);
+                return (wps.m_data.DoubleValue1);
             }
             public Double Angle(wpsPoint p1, wpsPoint p2)
             {
@@ -301,15 +301,15 @@ namespace velreVan
                 wps.m_data.prognr = 0;
                 wps.m_data.action = 310;
                 wps.m_data.anzStr = 0;
-                wps.m_data.d1 = p1.x;
-                wps.m_data.d2 = p1.y;
-                wps.m_data.d3 = p1.z;
-                wps.m_data.d4 = p2.x;
-                wps.m_data.d5 = p2.y;
-                wps.m_data.d6 = p2.z;
+                wps.m_data.DoubleValue1 = p1.x;
+                wps.m_data.DoubleValue2 = p1.y;
+                wps.m_data.DoubleValue3 = p1.z;
+                wps.m_data.DoubleValue4 = p2.x;
+                wps.m_data.DoubleValue5 = p2.y;
+                wps.m_data.DoubleValue6 = p2.z;
                 wps.DoCommand();
                 // The angle comes back in d1, overwriting the x of p1 that was sent.
-                return (wps.m_data.d1);
+                return (wps.m_data.DoubleValue1);
             }
         }
         //
@@ -333,9 +333,9 @@ namespace velreVan
                 wps.m_data.prognr = 0;
                 wps.m_data.action = 418;
                 wps.m_data.anzStr = 1;
-                wps.m_data.s1 = whichData;
+                wps.m_data.StringValue1 = whichData;
                 wps.DoCommand();
-                return (wps.m_data.s1);
+                return (wps.m_data.StringValue1);
             }
             //
             // Zum Abfragen des Zentimeter-Faktors
@@ -353,7 +353,7 @@ namespace velreVan
                 wps.m_data.action = 330;
                 wps.m_data.anzStr = 0;
                 wps.DoCommand();
-                return (wps.m_data.d1);
+                return (wps.m_data.DoubleValue1);
             }
             //
             // Zum Einstellen des Linien-Typ
@@ -369,11 +369,11 @@ namespace velreVan
                 wps.m_data.prognr = 0;
                 wps.m_data.action = 412;
                 wps.m_data.anzStr = 0;
-                wps.m_data.i1 = lt;
+                wps.m_data.IntValue1 = lt;
                 wps.DoCommand();
                 // All these setters return whatever the host leaves in i1. The -1 above is
                 // produced only locally.
-                return (wps.m_data.i1);
+                return (wps.m_data.IntValue1);
             }
             //
             // Zum Einstellen der Linien-Staerke
@@ -387,9 +387,9 @@ namespace velreVan
                 wps.m_data.prognr = 0;
                 wps.m_data.action = 411;
                 wps.m_data.anzStr = 0;
-                wps.m_data.i1 = wt;
+                wps.m_data.IntValue1 = wt;
                 wps.DoCommand();
-                return (wps.m_data.i1);
+                return (wps.m_data.IntValue1);
             }
             //
             // Zum Einstellen der Text-Staerke
@@ -403,9 +403,9 @@ namespace velreVan
                 wps.m_data.prognr = 0;
                 wps.m_data.action = 414;
                 wps.m_data.anzStr = 0;
-                wps.m_data.i1 = wt;
+                wps.m_data.IntValue1 = wt;
                 wps.DoCommand();
-                return (wps.m_data.i1);
+                return (wps.m_data.IntValue1);
             }
             //
             // Zum Einstellen der Text-Ausrichtung
@@ -419,9 +419,9 @@ namespace velreVan
                 wps.m_data.prognr = 0;
                 wps.m_data.action = 419;
                 wps.m_data.anzStr = 0;
-                wps.m_data.i1 = val;
+                wps.m_data.IntValue1 = val;
                 wps.DoCommand();
-                return (wps.m_data.i1);
+                return (wps.m_data.IntValue1);
             }
             //
             // Zum Einstellen der Text-Hoehe
@@ -436,9 +436,9 @@ namespace velreVan
                 wps.m_data.action = 407;
                 wps.m_data.anzStr = 0;
                 // The input goes in d1, but the result is read from i1.
-                wps.m_data.d1 = val;
+                wps.m_data.DoubleValue1 = val;
                 wps.DoCommand();
-                return (wps.m_data.i1);
+                return (wps.m_data.IntValue1);
             }
             //
             // Zum Einstellen des Text-Faktors
@@ -452,9 +452,9 @@ namespace velreVan
                 wps.m_data.prognr = 0;
                 wps.m_data.action = 436;
                 wps.m_data.anzStr = 0;
-                wps.m_data.d1 = val;
+                wps.m_data.DoubleValue1 = val;
                 wps.DoCommand();
-                return (wps.m_data.i1);
+                return (wps.m_data.IntValue1);
             }
             //
             // Zum einstellen der Text-Drehung
@@ -468,9 +468,9 @@ namespace velreVan
                 wps.m_data.prognr = 0;
                 wps.m_data.action = 408;
                 wps.m_data.anzStr = 0;
-                wps.m_data.d1 = val;
+                wps.m_data.DoubleValue1 = val;
                 wps.DoCommand();
-                return (wps.m_data.i1);
+                return (wps.m_data.IntValue1);
             }
             //
             // Zum einstellen der Zeichenfarbe 
@@ -484,9 +484,9 @@ namespace velreVan
                 wps.m_data.prognr = 0;
                 wps.m_data.action = 401;
                 wps.m_data.anzStr = 0;
-                wps.m_data.i1 = color;
+                wps.m_data.IntValue1 = color;
                 wps.DoCommand();
-                return (wps.m_data.i1);
+                return (wps.m_data.IntValue1);
             }
             //
             // Zum einstellen der Textfarbe 
@@ -500,9 +500,9 @@ namespace velreVan
                 wps.m_data.prognr = 0;
                 wps.m_data.action = 409;
                 wps.m_data.anzStr = 0;
-                wps.m_data.i1 = color;
+                wps.m_data.IntValue1 = color;
                 wps.DoCommand();
-                return (wps.m_data.i1);
+                return (wps.m_data.IntValue1);
             }
             //
             // Layer einstellen
@@ -517,8 +517,8 @@ namespace velreVan
                 wps.m_data.prognr = 0;
                 wps.m_data.action = 402;
                 wps.m_data.anzStr = 1;
-                wps.m_data.i1 = levelnr;
-                wps.m_data.s1 = layer;
+                wps.m_data.IntValue1 = levelnr;
+                wps.m_data.StringValue1 = layer;
                 // Unlike the other setters, this returns the DoCommand result instead of i1.
                 result = wps.DoCommand();
                 return (result);
@@ -559,12 +559,12 @@ namespace velreVan
                 wps.m_data.prognr = 0;
                 wps.m_data.action = 40;
                 wps.m_data.anzStr = 0;
-                wps.m_data.d1 = p1.x;
-                wps.m_data.d2 = p1.y;
-                wps.m_data.d3 = p1.z;
-                wps.m_data.d4 = p2.x;
-                wps.m_data.d5 = p2.y;
-                wps.m_data.d6 = p2.z;
+                wps.m_data.DoubleValue1 = p1.x;
+                wps.m_data.DoubleValue2 = p1.y;
+                wps.m_data.DoubleValue3 = p1.z;
+                wps.m_data.DoubleValue4 = p2.x;
+                wps.m_data.DoubleValue5 = p2.y;
+                wps.m_data.DoubleValue6 = p2.z;
                 // The draw methods return the DoCommand result, or -1 when not initialised.
                 result = wps.DoCommand();
                 return (result);
@@ -582,10 +582,10 @@ namespace velreVan
                 wps.m_data.prognr = 0;
                 wps.m_data.action = 410;
                 wps.m_data.anzStr = 1;
-                wps.m_data.d1 = p1.x;
-                wps.m_data.d2 = p1.y;
-                wps.m_data.d3 = p1.z;
-                wps.m_data.s1 = tx;
+                wps.m_data.DoubleValue1 = p1.x;
+                wps.m_data.DoubleValue2 = p1.y;
+                wps.m_data.DoubleValue3 = p1.z;
+                wps.m_data.StringValue1 = tx;
                 result = wps.DoCommand();
                 return (result);
             }
@@ -602,10 +602,10 @@ namespace velreVan
                 wps.m_data.prognr = 0;
                 wps.m_data.action = 41;
                 wps.m_data.anzStr = 0;
-                wps.m_data.d1 = p1.x;
-                wps.m_data.d2 = p1.y;
-                wps.m_data.d3 = p1.z;
-                wps.m_data.d4 = radius;
+                wps.m_data.DoubleValue1 = p1.x;
+                wps.m_data.DoubleValue2 = p1.y;
+                wps.m_data.DoubleValue3 = p1.z;
+                wps.m_data.DoubleValue4 = radius;
                 result = wps.DoCommand();
                 return (result);
             }
@@ -625,15 +625,15 @@ namespace velreVan
                 // match what the host expects for action 45.
                 wps.m_data.action = 45;
                 wps.m_data.anzStr = 0;
-                wps.m_data.d1 = p1.x;
-                wps.m_data.d2 = p1.y;
-                wps.m_data.d3 = p1.z;
-                wps.m_data.d4 = p2.x;
-                wps.m_data.d5 = p2.y;
-                wps.m_data.d6 = p2.z;
-                wps.m_data.d7 = p3.x;
-                wps.m_data.d8 = p3.y;
-                wps.m_data.d9 = p3.z;
+                wps.m_data.DoubleValue1 = p1.x;
+                wps.m_data.DoubleValue2 = p1.y;
+                wps.m_data.DoubleValue3 = p1.z;
+                wps.m_data.DoubleValue4 = p2.x;
+                wps.m_data.DoubleValue5 = p2.y;
+                wps.m_data.DoubleValue6 = p2.z;
+                wps.m_data.DoubleValue7 = p3.x;
+                wps.m_data.DoubleValue8 = p3.y;
+                wps.m_data.DoubleValue9 = p3.z;
                 result = wps.DoCommand();
                 return (result);
             }
@@ -652,14 +652,14 @@ namespace velreVan
                 wps.m_data.prognr = 0;
                 wps.m_data.action = 42;
                 wps.m_data.anzStr = 0;
-                wps.m_data.d1 = p1.x;
-                wps.m_data.d2 = p1.y;
-                wps.m_data.d3 = p1.z;
-                wps.m_data.d4 = radius;
+                wps.m_data.DoubleValue1 = p1.x;
+                wps.m_data.DoubleValue2 = p1.y;
+                wps.m_data.DoubleValue3 = p1.z;
+                wps.m_data.DoubleValue4 = radius;
                 // Both angles are passed straight through without unit conversion, so they must
                 // already be in the host's angle unit.
-                wps.m_data.d5 = anfwi;
-                wps.m_data.d6 = endwi;
+                wps.m_data.DoubleValue5 = anfwi;
+                wps.m_data.DoubleValue6 = endwi;
                 result = wps.DoCommand();
                 return (result);
             }
@@ -678,15 +678,15 @@ namespace velreVan
                 // This uses the same slot layout as the three-point Circle: p1, then p2, then p3.
                 wps.m_data.action = 44;
                 wps.m_data.anzStr = 0;
-                wps.m_data.d1 = p1.x;
-                wps.m_data.d2 = p1.y;
-                wps.m_data.d3 = p1.z;
-                wps.m_data.d4 = p2.x;
-                wps.m_data.d5 = p2.y;
-                wps.m_data.d6 = p2.z;
-                wps.m_data.d7 = p3.x;
-                wps.m_data.d8 = p3.y;
-                wps.m_data.d9 = p3.z;
+                wps.m_data.DoubleValue1 = p1.x;
+                wps.m_data.DoubleValue2 = p1.y;
+                wps.m_data.DoubleValue3 = p1.z;
+                wps.m_data.DoubleValue4 = p2.x;
+                wps.m_data.DoubleValue5 = p2.y;
+                wps.m_data.DoubleValue6 = p2.z;
+                wps.m_data.DoubleValue7 = p3.x;
+                wps.m_data.DoubleValue8 = p3.y;
+                wps.m_data.DoubleValue9 = p3.z;
                 result = wps.DoCommand();
                 return (result);
             }

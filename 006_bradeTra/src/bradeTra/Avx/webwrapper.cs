@@ -62,9 +62,9 @@ namespace bradeTra.Avx
                 NetNamedPipeBinding binding1 = null;
                 NetTcpBinding binding2 = null;
                 ServiceEndpoint ep = null;
-                // Module1.gx selects the transport: 0 gives a named pipe, 1 gives TCP; any other
+                // Module1.IsNetTcpUri selects the transport: 0 gives a named pipe, 1 gives TCP; any other
                 // value adds no endpoint and Open is still attempted.
-                int SetLocation = Module1.gx(UriName);
+                int SetLocation = Module1.IsNetTcpUri(UriName);
 
                 if (SetLocation == 0) //local
                 {
@@ -98,6 +98,20 @@ namespace bradeTra.Avx
                 if (Module1._showMessage == 1)
                     MessageBox.Show(msg);
                 return false;
+            }
+        }
+
+        public void CloseHost()
+        {
+            try
+            {
+                if (m_host != null)
+                    m_host.Close();
+            }
+            catch (Exception ex)
+            {
+                ShowMessage("CloseHost\n" + ex.Message.ToString());
+                m_host.Abort();
             }
         }
 
@@ -290,7 +304,7 @@ namespace bradeTra.Avx
                 }
                 fullserverPipeName = fullserverPipeName + PipeNameIn;
                 endpoint = new EndpointAddress(fullserverPipeName);
-                i = Module1.gx(fullserverPipeName);
+                i = Module1.IsNetTcpUri(fullserverPipeName);
                 if (i == 0) // GLOBAL (this computer)
                 {
                     binding1 = new NetNamedPipeBinding();
@@ -329,7 +343,7 @@ namespace bradeTra.Avx
                     }
                 }
 
-                // If gx returned neither 0 nor 1, m_pipeFactory is still null or left over from an
+                // If IsNetTcpUri returned neither 0 nor 1, m_pipeFactory is still null or left over from an
                 // earlier call.
                 m_pipeProxy = m_pipeFactory.CreateChannel();
 
@@ -385,6 +399,22 @@ namespace bradeTra.Avx
                 return -1000;
             }
             return ret;
+        }
+
+        // leaves the server's client list and closes the channel factory
+        public void CloseClient(int clientId)
+        {
+            try
+            {
+                m_pipeProxy.ExitServerCallbacks(clientId);
+                m_pipeFactory.Close();
+            }
+            catch (Exception ex)
+            {
+                ShowMessage("CloseClient\n" + ex.Message.ToString());
+                if (m_pipeFactory != null)
+                    m_pipeFactory.Abort();
+            }
         }
 
         // arg2 - serverSlot

@@ -7,6 +7,9 @@ using bradeTra.Avx;
 
 internal partial class Module1
 {
+	// Message boxes show only while this is 1; bradeTra_RunServerAsService(1) turns them off.
+	internal static int _showMessage = 1;
+
 	internal unsafe static int Jet32InterfaceCB(solrevo_WcfCallbackStruct* cmd, int clientId)
 	{
 		return 0;
@@ -67,6 +70,32 @@ internal partial class Module1
 			num = _showMessage;
 		}
 		_showMessage = num;
+	}
+
+	internal static bool bradeTra_OpenServer(string uriName, string pipeName, nint p1, nint p2, nint p3, nint p4, nint p5, nint p6)
+	{
+		Server.Instance.s1 = new bradeTra.Avx.Server();
+		return Server.Instance.s1.OpenHost(uriName, pipeName, p1, p2, p3, p4, p5, p6);
+	}
+
+	internal static bool bradeTra_OpenClient(string server, int port, string pipeName, int timeOut, IntPtr clientCallback)
+	{
+		Client.Instance.c1 = new bradeTra.Avx.Client();
+		return Client.Instance.c1.OpenClient(server, port, pipeName, timeOut, clientCallback);
+	}
+
+	internal static int bradeTra_SetServerCallBack(string user, int serverSlot)
+	{
+		int result;
+		if (Client.Instance.c1 == null)
+		{
+			result = -1000;
+		}
+		else
+		{
+			result = Client.Instance.c1.SetServerCallBack(user, serverSlot);
+		}
+		return result;
 	}
 
 	internal static void bradeTra_CloseServer()
@@ -143,7 +172,7 @@ namespace bradeTra.Avx
 			{
 				// Any exception from marshalling or the native call becomes -1000, the same code
 				// used when no server or client exists.
-				result = ((MyAvxCallback)Marshal.GetDelegateForFunctionPointer(m_pClientUnmanagedAdress, typeof(MyAvxCallback))).Invoke(ref Values, clientId);
+				result = ((MyAvxCallback)Marshal.GetDelegateForFunctionPointer(m_pClientUnmanagedAdress, typeof(MyAvxCallback))).Invoke(Values, clientId);
 			}
 			catch (Exception ex)
 			{
@@ -192,12 +221,19 @@ namespace bradeTra.Avx
 			return 1;
 		}
 
-		public virtual int ServerAction(out byte[] Values, int serverSlot)
+		public virtual int InitServerCallbacks(string user, int serverSlot)
+		{
+			ICallbacks cb = OperationContext.Current.GetCallbackChannel<ICallbacks>();
+			m_ClientId = m_ClientId + 1;
+			m_ClientCallBacks.Add(new ClientCallBacks { Id = m_ClientId, serverSlot = serverSlot, User = user, cb = cb });
+			return m_ClientId;
+		}
+
+		public virtual int ServerAction(ref byte[] Values, int serverSlot)
 		{
 			IntPtr intPtr = default(IntPtr);
 			MyAvxCallback myAvxCallback = null;
 			int result;
-			Values = null;
 			try
 			{
 				myAvxCallback = null;
@@ -232,9 +268,7 @@ namespace bradeTra.Avx
 				// the delegate is rebuilt on every call, so a changed address takes effect at
 				// once.
 				myAvxCallback = (MyAvxCallback)Marshal.GetDelegateForFunctionPointer(intPtr, typeof(MyAvxCallback));
-				// Values starts as null, so the native callback decides whether anything is
-				// returned to the caller.
-				result = myAvxCallback(ref Values, m_ClientId);
+				result = myAvxCallback(Values, m_ClientId);
 			}
 			catch (Exception ex)
 			{
