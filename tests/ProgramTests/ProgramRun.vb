@@ -7,11 +7,13 @@ Imports System.Threading
 ''' </summary>
 Public Class ProgramRun
     Public ReadOnly Messages As New List(Of String)
-    Public MainForm As Form
+    Private m_main As Form
+    Private ReadOnly m_program As Assembly
     Private ReadOnly m_thread As Thread
     Private m_error As Exception
 
     Public Sub New(ByVal program As Assembly, ByVal ParamArray args() As String)
+        m_program = program
         m_thread = New Thread(Sub()
                                   Try
                                       AppDomain.CurrentDomain.ExecuteAssembly(program.Location, args)
@@ -22,10 +24,22 @@ Public Class ProgramRun
         m_thread.SetApartmentState(ApartmentState.STA)
         m_thread.IsBackground = True
         m_thread.Start()
-        MainForm = WaitFor(Function() FindForm(program))
     End Sub
 
-    Private Shared Function FindForm(ByVal program As Assembly) As Form
+    ''' <summary>The program's main form, once it shows.</summary>
+    Public ReadOnly Property MainForm As Form
+        Get
+            If m_main Is Nothing Then
+                m_main = WaitFor(Function() OpenForm(m_program))
+                Run(Sub()
+                    End Sub)
+            End If
+            Return m_main
+        End Get
+    End Property
+
+    ''' <summary>A visible form of the given assembly, or Nothing.</summary>
+    Public Shared Function OpenForm(ByVal program As Assembly) As Form
         For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
             If f.GetType().Assembly Is program AndAlso f.Visible Then Return f
         Next
@@ -47,13 +61,12 @@ Public Class ProgramRun
 
     Public Sub AnswerMessageBoxes()
         For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
-            If f.GetType().Name = "MessageBoxForm" Then
+            If f.GetType().Name = "MessageBoxForm" AndAlso f.Visible Then
                 Dim text As Object = f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(f)
                 SyncLock Messages
                     Messages.Add(f.Text & ": " & CStr(text))
                 End SyncLock
-                f.BeginInvoke(Sub() f.Close())
-                Thread.Sleep(100)
+                f.Invoke(Sub() f.Close())
             End If
         Next
     End Sub
@@ -73,14 +86,15 @@ Public Class ProgramRun
         Run(Sub() Control(Of Button)(name).PerformClick())
     End Sub
 
-    Public Function Closed() As Boolean
-        Return WaitFor(Function() If(Not m_thread.IsAlive, "", Nothing)) IsNot Nothing
+    ''' <summary>True once the program has ended (its main form closed).</summary>
+    Public Function Ended() As Boolean
+        Return WaitFor(Function() If(m_thread.IsAlive, Nothing, "")) IsNot Nothing
     End Function
 
     Public Sub Close()
         If m_thread.IsAlive Then
             MainForm.BeginInvoke(Sub() MainForm.Close())
-            WaitFor(Function() If(Not m_thread.IsAlive, "", Nothing))
+            Ended()
         End If
     End Sub
 End Class
