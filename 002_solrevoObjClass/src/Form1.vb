@@ -162,7 +162,7 @@ Public Class Form1
         End Try
 
         ' Column order matters. Index 0 becomes the checkbox, index 1 is the name used by
-        ' WriteTempData and Button1_Click, and index 5 is shrunk to width 1.
+        ' WriteTempData and Button1_Click, and index 5 is shrunk to its minimum width.
         x = "Select WECO_IS_HIDDEN, WECO_TABLE_NAME, WECO_DESCR1, WECO_LAYER, WECO_MACRO, WECO_PK_ID"
         x = x & " From "
         x = x & m_TableSpace
@@ -231,7 +231,7 @@ Public Class Form1
                 DataGridView1.Columns.Item(2).Width = 180
                 DataGridView1.Columns.Item(3).Width = 154
                 DataGridView1.Columns.Item(4).Width = DataGridView1.Columns.Item(3).Width
-                DataGridView1.Columns.Item(5).Width = 1
+                DataGridView1.Columns.Item(5).Width = DataGridView1.Columns.Item(5).MinimumWidth
             Catch ex As Exception
                 MessageBox.Show(ex.Message, "Beim Füllen der Liste ist ein Fehler aufgetreten.")
             End Try

@@ -54,7 +54,10 @@ Public Class ProgramRun
             Dim r As T = found()
             If r IsNot Nothing Then Return r
             If m_error IsNot Nothing Then Throw New Exception("program failed", m_error)
-            If DateTime.Now > until Then Throw New TimeoutException()
+            If DateTime.Now > until Then
+                Throw New TimeoutException("open: " & String.Join(", ", Application.OpenForms.Cast(Of Form).Select(Function(f) f.GetType().Name & " " & f.Text)) &
+                                           "; messages: " & String.Join(" | ", Messages))
+            End If
             Thread.Sleep(50)
         Loop
     End Function
