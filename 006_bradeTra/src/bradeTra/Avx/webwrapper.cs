@@ -189,7 +189,7 @@ namespace bradeTra.Avx
                     sbyte* oo = ss;
                     // The offset is chosen so that each source address plus sz lands at cmd+40,
                     // which copies the ANSI user name, terminator included, to offset 40 of cmd.
-                    int sz = (int)((nint)cmd - (nint)ss + 40);
+                    nint sz = (nint)cmd - (nint)ss + 40;
                     sbyte ll;
                     do
                     {
@@ -257,6 +257,7 @@ namespace bradeTra.Avx
                 allDone.Set();
                 socket = ar.AsyncState as Socket;
                 socket.EndConnect(ar);
+                socket.Close();   // the probe only tests the port
             }
             catch (Exception oe)
             {
@@ -321,15 +322,14 @@ namespace bradeTra.Avx
                     TimeSpan closetimeout = new TimeSpan(24, 0, 0);
                     binding2.CloseTimeout = closetimeout;
                     m_pipeFactory = new DuplexChannelFactory<IAvxCommand>(m_Callback, binding2, endpoint);
-                    // The port probe uses serverIn as the host name, so serverIn must not include
-                    // a scheme prefix when probing.
+                    // The port probe connects to the host of the endpoint address.
                     if (timeOut > 0)
                     { // Test for port availability
                         try
                         {
                             AsyncCallback oCallback = new AsyncCallback(ConnectCallback1);
                             Socket testSocket = new Socket(AddressFamily.InterNetwork, SocketType.Stream, ProtocolType.Tcp);
-                            if (!testSocket.BeginConnect(serverIn, port, oCallback, testSocket).AsyncWaitHandle.WaitOne(timeOut, true))
+                            if (!testSocket.BeginConnect(endpoint.Uri.Host, port, oCallback, testSocket).AsyncWaitHandle.WaitOne(timeOut, true))
                             {
                                 ShowMessage("OpenClient-AsyncWait->WaitOne InterNetwork Socket failed\n");
                                 return false;

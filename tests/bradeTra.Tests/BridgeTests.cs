@@ -1,0 +1,142 @@
+using System;
+using System.Runtime.InteropServices;
+using bradeTra.Avx;
+using Xunit;
+
+/// <summary>The bradeTra bridge driven through Module1, as the native host calls it.</summary>
+public unsafe class BridgeTests : IDisposable
+{
+    static int port = 8800;
+
+    // Native server functions: the first writes the number at offset 0 plus one to offset 4.
+    static readonly MyAvxCallback First = (data, clientId) =>
+    {
+        BitConverter.GetBytes(BitConverter.ToInt32(data, 0) + 1).CopyTo(data, 4);
+        return 11;
+    };
+    static readonly MyAvxCallback Second = (data, clientId) => 22;
+    static readonly MyAvxCallback ClientFunction = (data, clientId) => 33;
+
+    static IntPtr Pointer(MyAvxCallback f) => Marshal.GetFunctionPointerForDelegate(f);
+
+    public BridgeTests()
+    {
+        Module1.bradeTra_RunServerAsService(1);
+    }
+
+    public void Dispose()
+    {
+        Module1.bradeTra_CloseServer();
+        Server.Instance.s1 = null;
+        Client.Instance.c1 = null;
+    }
+
+    static bool OpenServer()
+    {
+        port++;
+        IntPtr p2 = Pointer(Second);
+        return Module1.bradeTra_OpenServer("net.tcp://localhost:" + port, "Avx", Pointer(First), p2, p2, p2, p2, p2);
+    }
+
+    static bool OpenClient(int timeOut) =>
+        Module1.bradeTra_OpenClient("net.tcp://localhost", port, "/Avx/Avx", timeOut, Pointer(ClientFunction));
+
+    [Fact]
+    public void OpenServer_OnTcpAndNamedPipe()
+    {
+        Assert.True(OpenServer());
+        Module1.bradeTra_CloseServer();
+        Assert.True(Module1.bradeTra_OpenServer("net.pipe://localhost", "AvxPipe" + port, IntPtr.Zero, IntPtr.Zero, IntPtr.Zero, IntPtr.Zero, IntPtr.Zero, IntPtr.Zero));
+        Assert.False(Module1.bradeTra_OpenServer("kein uri", "Avx", IntPtr.Zero, IntPtr.Zero, IntPtr.Zero, IntPtr.Zero, IntPtr.Zero, IntPtr.Zero));
+    }
+
+    [Fact]
+    public void OpenClient_WithAndWithoutTestCall_RegistersWithUserAndSlot()
+    {
+        Assert.True(OpenServer());
+        Assert.True(OpenClient(0));
+        Assert.Equal(1, Module1.bradeTra_SetServerCallBack("anna", 3));
+        Assert.True(OpenClient(-2000));
+        Assert.Equal(2, Module1.bradeTra_SetServerCallBack("bert", 4));
+
+        var cmd = new solrevo_WcfCallbackStruct();
+        byte* b = (byte*)&cmd;
+        Assert.Equal(2, Module1.bradeTra_GetClient(&cmd, -1));
+        Assert.Equal(0, Module1.bradeTra_GetClient(&cmd, 1));
+        Assert.Equal("bert", Marshal.PtrToStringAnsi((IntPtr)(b + 40)));
+        Assert.Equal(2, *(int*)(b + 4));
+        Assert.Equal(4, *(int*)(b + 8));
+        Assert.Equal(-1001, Module1.bradeTra_GetClient(&cmd, 2));
+    }
+
+    [Fact]
+    public void OpenClient_ToClosedPort_FailsTheProbe()
+    {
+        port++;
+        Assert.False(OpenClient(500));
+    }
+
+    [Fact]
+    public void CallServer_BySlot_PassesTheBufferBothWays()
+    {
+        Assert.True(OpenServer());
+        Assert.True(OpenClient(0));
+        var cmd = new solrevo_WcfCallbackStruct();
+        byte* b = (byte*)&cmd;
+        *(int*)b = 41;
+        Assert.Equal(11, Module1.bradeTra_CallServer(&cmd, 0));
+        Assert.Equal(42, *(int*)(b + 4));
+        *(int*)b = 9;
+        Assert.Equal(11, Module1.bradeTra_CallServer(&cmd, 1));
+        Assert.Equal(10, *(int*)(b + 4));
+        Assert.Equal(22, Module1.bradeTra_CallServer(&cmd, 6));
+        Assert.Equal(-1000, Module1.bradeTra_CallServer(&cmd, 7));
+        Assert.Equal(-1000, Module1.bradeTra_CallServer(&cmd, -1));
+    }
+
+    [Fact]
+    public void CallClient_WithoutMatchingClient_Answers1000()
+    {
+        Assert.True(OpenServer());
+        Assert.True(OpenClient(0));
+        Assert.Equal(1, Module1.bradeTra_SetServerCallBack("anna", 0));
+        var cmd = new solrevo_WcfCallbackStruct();
+        Assert.Equal(-1000, Module1.bradeTra_CallClient(&cmd, 5));
+    }
+
+    [Fact]
+    public void EntryPoints_WithoutServerOrClient_Answer1000()
+    {
+        var cmd = new solrevo_WcfCallbackStruct();
+        Assert.Equal(-1000, Module1.bradeTra_SetServerCallBack("anna", 0));
+        Assert.Equal(-1000, Module1.bradeTra_CallServer(&cmd, 0));
+        Assert.Equal(-1000, Module1.bradeTra_CallClient(&cmd, -99));
+        Assert.Equal(-1000, Module1.bradeTra_GetClient(&cmd, -1));
+    }
+
+    [Fact]
+    public void CloseClient_LeavesTheList_AndCloseServerEndsCalls()
+    {
+        Assert.True(OpenServer());
+        Assert.True(OpenClient(0));
+        Assert.Equal(1, Module1.bradeTra_SetServerCallBack("anna", 0));
+        Assert.True(OpenClient(0));
+        Assert.Equal(2, Module1.bradeTra_SetServerCallBack("bert", 0));
+        var cmd = new solrevo_WcfCallbackStruct();
+        Module1.bradeTra_CloseClient(2);
+        Assert.Equal(1, Module1.bradeTra_GetClient(&cmd, -1));
+        Assert.Equal(0, Module1.bradeTra_GetClient(&cmd, 0));
+        Assert.Equal(1, *(int*)((byte*)&cmd + 4));
+
+        Assert.True(OpenClient(0));
+        Module1.bradeTra_CloseServer();
+        Assert.Equal(-1000, Module1.bradeTra_CallServer(&cmd, 0));
+    }
+
+    [Fact]
+    public void RunProg_StartsAProgram_AndAnswersFalseForAMissingOne()
+    {
+        Assert.True(Module1.solrevo_RunProg("/bin/sh", "-c true", 0));
+        Assert.False(Module1.solrevo_RunProg("/kein/programm", "", 0));
+    }
+}
