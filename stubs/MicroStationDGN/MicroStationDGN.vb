@@ -10,9 +10,6 @@ Namespace MicroStationDGN
 
     Public Enum MsdV7Action
         msdV7ActionAskUser = 0
-        msdV7ActionWorkmode = 1
-        msdV7ActionUpgradeToV8 = 2
-        msdV7ActionReadOnly = 3
     End Enum
 
     <ProgId("MicroStationDGN.Application")>
@@ -117,12 +114,6 @@ Namespace MicroStationDGN
         Friend Sub New(ByVal list As List(Of Attachment))
             m_list = list
         End Sub
-
-        Public ReadOnly Property Count As Integer
-            Get
-                Return m_list.Count
-            End Get
-        End Property
 
         Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
             Return m_list.ToArray().GetEnumerator()

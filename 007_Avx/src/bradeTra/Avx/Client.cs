@@ -75,7 +75,7 @@ namespace bradeTra.Avx
 
                 endPoint = new EndpointAddress(connect);
 
-                int partsFound = Module1.parseCheck(connect);
+                int partsFound = Module1.IsNetTcpUri(connect);
 
                 if (partsFound == 0)
                 {

@@ -44,7 +44,7 @@ namespace bradeTra.Avx
                 Uri[] base1 = { new Uri(UriName + "/" + PipeName) };
                 m_host = new ServiceHost(m_avxCmd,base1);
 
-                int partsFound = Module1.parseCheck(UriName);
+                int partsFound = Module1.IsNetTcpUri(UriName);
 
                 if (partsFound == 0)
                 {
