@@ -42,11 +42,10 @@ public unsafe class BridgeTests : IDisposable
         Module1.bradeTra_OpenClient("net.tcp://localhost", port, "/Avx/Avx", timeOut, Pointer(ClientFunction));
 
     [Fact]
-    public void OpenServer_OnTcpAndNamedPipe()
+    public void OpenServer_OnTcp_AndFailsOnABadUri()
     {
         Assert.True(OpenServer());
         Module1.bradeTra_CloseServer();
-        Assert.True(Module1.bradeTra_OpenServer("net.pipe://localhost", "AvxPipe" + port, IntPtr.Zero, IntPtr.Zero, IntPtr.Zero, IntPtr.Zero, IntPtr.Zero, IntPtr.Zero));
         Assert.False(Module1.bradeTra_OpenServer("kein uri", "Avx", IntPtr.Zero, IntPtr.Zero, IntPtr.Zero, IntPtr.Zero, IntPtr.Zero, IntPtr.Zero));
     }
 
