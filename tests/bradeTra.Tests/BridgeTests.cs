@@ -1,4 +1,5 @@
 using System;
+using System.Collections.Generic;
 using System.Runtime.InteropServices;
 using bradeTra.Avx;
 using Xunit;
@@ -7,6 +8,7 @@ using Xunit;
 public unsafe class BridgeTests : IDisposable
 {
     static int port = 8800;
+    readonly List<bradeTra.Avx.Client> opened = new List<bradeTra.Avx.Client>();
 
     // Native server functions: the first writes the number at offset 0 plus one to offset 4.
     static readonly MyAvxCallback First = (data, clientId) =>
@@ -24,8 +26,11 @@ public unsafe class BridgeTests : IDisposable
         Module1.bradeTra_RunServerAsService(1);
     }
 
+    // As the native host ends: its clients first, then the server.
     public void Dispose()
     {
+        foreach (var client in opened)
+            client.CloseClient(-1);
         Module1.bradeTra_CloseServer();
         Server.Instance.s1 = null;
         Client.Instance.c1 = null;
@@ -38,15 +43,11 @@ public unsafe class BridgeTests : IDisposable
         return Module1.bradeTra_OpenServer("net.tcp://localhost:" + port, "Avx", Pointer(First), p2, p2, p2, p2, p2);
     }
 
-    static bool OpenClient(int timeOut) =>
-        Module1.bradeTra_OpenClient("net.tcp://localhost", port, "/Avx/Avx", timeOut, Pointer(ClientFunction));
-
-    [Fact]
-    public void OpenServer_OnTcp_AndFailsOnABadUri()
+    bool OpenClient(int timeOut)
     {
-        Assert.True(OpenServer());
-        Module1.bradeTra_CloseServer();
-        Assert.False(Module1.bradeTra_OpenServer("kein uri", "Avx", IntPtr.Zero, IntPtr.Zero, IntPtr.Zero, IntPtr.Zero, IntPtr.Zero, IntPtr.Zero));
+        bool ok = Module1.bradeTra_OpenClient("net.tcp://localhost", port, "/Avx/Avx", timeOut, Pointer(ClientFunction));
+        opened.Add(Client.Instance.c1);
+        return ok;
     }
 
     [Fact]
@@ -104,17 +105,18 @@ public unsafe class BridgeTests : IDisposable
     }
 
     [Fact]
-    public void EntryPoints_WithoutServerOrClient_Answer1000()
+    public void EntryPoints_WithoutServerOrClient_Answer1000_AndABadUriOpensNoServer()
     {
         var cmd = new solrevo_WcfCallbackStruct();
         Assert.Equal(-1000, Module1.bradeTra_SetServerCallBack("anna", 0));
         Assert.Equal(-1000, Module1.bradeTra_CallServer(&cmd, 0));
         Assert.Equal(-1000, Module1.bradeTra_CallClient(&cmd, -99));
         Assert.Equal(-1000, Module1.bradeTra_GetClient(&cmd, -1));
+        Assert.False(Module1.bradeTra_OpenServer("kein uri", "Avx", IntPtr.Zero, IntPtr.Zero, IntPtr.Zero, IntPtr.Zero, IntPtr.Zero, IntPtr.Zero));
     }
 
     [Fact]
-    public void CloseClient_LeavesTheList_AndCloseServerEndsCalls()
+    public void CloseClient_LeavesTheList_AndCloseServerClosesThePort()
     {
         Assert.True(OpenServer());
         Assert.True(OpenClient(0));
@@ -126,10 +128,11 @@ public unsafe class BridgeTests : IDisposable
         Assert.Equal(1, Module1.bradeTra_GetClient(&cmd, -1));
         Assert.Equal(0, Module1.bradeTra_GetClient(&cmd, 0));
         Assert.Equal(1, *(int*)((byte*)&cmd + 4));
+        opened[0].CloseClient(1);
+        Assert.Equal(0, Module1.bradeTra_GetClient(&cmd, -1));
 
-        Assert.True(OpenClient(0));
         Module1.bradeTra_CloseServer();
-        Assert.Equal(-1000, Module1.bradeTra_CallServer(&cmd, 0));
+        Assert.False(OpenClient(500));   // the port is closed
     }
 
     [Fact]
