@@ -138,7 +138,7 @@ public unsafe class BridgeTests : IDisposable
     [Fact]
     public void RunProg_StartsAProgram_AndAnswersFalseForAMissingOne()
     {
-        Assert.True(Module1.solrevo_RunProg("/bin/sh", "-c true", 0));
+        Assert.True(Module1.solrevo_RunProg("/bin/sleep", "2", 0));
         Assert.False(Module1.solrevo_RunProg("/kein/programm", "", 0));
     }
 }
