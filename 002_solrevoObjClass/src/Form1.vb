@@ -331,6 +331,7 @@ Public Class Form1
         ' update fails.
         WriteTempData(2)
 
+        Me.BindingContext(myDataSet, m_fillStr).EndCurrentEdit()
         myOleDbConnection.Open()
         Try
             ' On failure the connection is closed and the method returns, leaving the form open.

@@ -81,19 +81,16 @@ Public Class ObjClassTests
     <Fact>
     Sub SaveAndClose_WritesResultAndBothTables()
         Start()
-        ' As a user ticks row 0 and row 2, then clicks into another row.
+        ' As a user's first click in the grid unticks row 0, the current row, and saves at once.
         m_run.Run(Sub()
                       Grid().CurrentCell = Grid().Rows(0).Cells(0)
                       Grid().Rows(0).Cells(0).Value = False
-                      Grid().CurrentCell = Grid().Rows(2).Cells(0)
-                      Grid().Rows(2).Cells(0).Value = True
-                      Grid().CurrentCell = Grid().Rows(1).Cells(1)
                   End Sub)
         m_run.Click("Button1")
         Assert.True(m_run.Ended())
-        Assert.Equal({"2", "DECKE", "TUER", "..."}, IO.File.ReadAllLines(ResultFile))
-        Assert.Equal({"False", "False", "True"}, m_db.Column("SELECT WECO_IS_HIDDEN FROM WECO_OBJECT_TABLENAMES ORDER BY WECO_TABLE_NAME"))
-        Assert.Equal({"False", "False", "True"}, m_db.Column("SELECT WECO_IS_HIDDEN FROM WECO_OBJECTS ORDER BY WECO_TABLE_NAME"))
+        Assert.Equal({"2", "DECKE", "TUER", "WAND", "..."}, IO.File.ReadAllLines(ResultFile))
+        Assert.Equal({"False", "False", "False"}, m_db.Column("SELECT WECO_IS_HIDDEN FROM WECO_OBJECT_TABLENAMES ORDER BY WECO_TABLE_NAME"))
+        Assert.Equal({"False", "False", "False"}, m_db.Column("SELECT WECO_IS_HIDDEN FROM WECO_OBJECTS ORDER BY WECO_TABLE_NAME"))
         Assert.Empty(m_run.Messages)
     End Sub
 
