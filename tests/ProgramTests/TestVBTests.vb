@@ -182,9 +182,11 @@ Public Class TestVBTests
         StartCad(1)
         Dim p = StartTestVB()
         Dim cad = CadApplication.Running(1)
-        cad.Settings("AUFKURZ") = "P-neu"
+        Dim file = IO.Path.Combine(m_dir, "Application1.txt")
+        IO.File.WriteAllLines(file, IO.File.ReadAllLines(file).Select(Function(l) If(l.StartsWith("AUFKURZ="), "AUFKURZ=P-neu", l)).Concat({"FIRMA_TEL=0123 456"}))
         p.Run(Sub() cad.MenuFunction())
         Assert.Equal("P-neu", Info(p, 1))
+        Assert.Equal("0123 456", Info(p, 32))
         Assert.Equal(34, p.Control(Of ListView)("ListViewPrjInfo").Items.Count)
     End Sub
 End Class
