@@ -67,6 +67,14 @@ public unsafe class BridgeTests : IDisposable
         Assert.Equal(2, *(int*)(b + 4));
         Assert.Equal(4, *(int*)(b + 8));
         Assert.Equal(-1001, Module1.bradeTra_GetClient(&cmd, 2));
+
+        // a long user name is cut to the 511 bytes left in the block; what follows it stays
+        Assert.True(OpenClient(0));
+        Assert.Equal(3, Module1.bradeTra_SetServerCallBack(new string('c', 600), 5));
+        byte* big = stackalloc byte[1200];
+        Assert.Equal(0, Module1.bradeTra_GetClient((solrevo_WcfCallbackStruct*)big, 2));
+        Assert.Equal(new string('c', 511), Marshal.PtrToStringAnsi((IntPtr)(big + 40)));
+        Assert.Equal(0, big[600]);
     }
 
     [Fact]

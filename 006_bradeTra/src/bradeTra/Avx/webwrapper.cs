@@ -41,7 +41,8 @@ namespace bradeTra.Avx
         public Boolean OpenHost(string UriName, string PipeName, nint p1, nint p2, nint p3, nint p4, nint p5, nint p6)
         {
             // A new service object is created on every call, so any previously registered client
-            // callbacks are dropped.
+            // callbacks are dropped; the previous host is closed.
+            CloseHost();
             m_avxCmd = new AvxCommand();
             try
             {
@@ -97,6 +98,8 @@ namespace bradeTra.Avx
                 msg = ex.Message.ToString() + comma + UriName + comma + PipeName;
                 if (Module1._showMessage == 1)
                     MessageBox.Show(msg);
+                if (m_host != null)
+                    m_host.Abort();
                 return false;
             }
         }
@@ -131,14 +134,24 @@ namespace bradeTra.Avx
                 int bfrsize = 552;
                 values = new byte[bfrsize]; // equals the size of the buffer - 'solrevo_WcfCallbackStruct' + 'solrevo_FunctionBuffer'
                 Marshal.Copy(data, values, 0, bfrsize);
-                foreach (var element in m_avxCmd.m_ClientCallBacks)
+                // A copy of the list, as a service call may remove a client meanwhile.
+                foreach (var element in m_avxCmd.m_ClientCallBacks.ToArray())
                 {
                     int client = element.Id;
                     // A clientId of -99 broadcasts to every registered callback; any other value
                     // stops at the first matching id.
                     if ((client == clientId) || (clientId == -99))
                     { //for specific client -or- broadcast
-                        ret = element.cb.MyCallbackFunction(ref values, client);
+                        try
+                        {
+                            ret = element.cb.MyCallbackFunction(ref values, client);
+                        }
+                        catch (Exception ex) when (clientId == -99)
+                        {
+                            // a broadcast skips a client that cannot be reached and goes on
+                            ShowMessage(ex.Message.ToString());
+                            continue;
+                        }
                         pt = (IntPtr)cmd;
 
                         // During a broadcast each client's reply overwrites the previous one, so
@@ -149,7 +162,7 @@ namespace bradeTra.Avx
                         {
                             hold = hold + 1;
                             // In broadcast mode the return value is the number of clients reached,
-                            // for example 3 after three callbacks. With no match it stays -1000.
+                            // for example 3 after three callbacks. With none reached it stays -1000.
                             ret = hold;
                         }
                     }
@@ -188,12 +201,13 @@ namespace bradeTra.Avx
                     sbyte* ss = (sbyte*)ptr;
                     sbyte* oo = ss;
                     // The offset is chosen so that each source address plus sz lands at cmd+40,
-                    // which copies the ANSI user name, terminator included, to offset 40 of cmd.
+                    // which copies the ANSI user name, terminator included, to offset 40 of cmd;
+                    // a longer name is cut at 511 bytes, the room left in the 552-byte block.
                     nint sz = (nint)cmd - (nint)ss + 40;
                     sbyte ll;
                     do
                     {
-                        ll = *oo;
+                        ll = (oo - ss < 552 - 40 - 1) ? *oo : (sbyte)0;
                         *(sbyte*)(sz + (nint)oo) = ll;
                         oo++;
                     } while (ll != 0);
@@ -226,8 +240,8 @@ namespace bradeTra.Avx
     public class Client
     {
         /// <summary>
-        /// This event is static, so it is shared by every Client instance; it is set but never
-        /// waited on here.
+        /// This event is static, so it is shared by every Client instance; it is set when the port
+        /// probe has ended.
         /// </summary>
         static ManualResetEvent allDone = new ManualResetEvent(false);
 
@@ -245,8 +259,8 @@ namespace bradeTra.Avx
         }
 
         /// <summary>
-        /// Completes the port probe started in OpenClient. A refused connection is reported here
-        /// and does not change OpenClient's result.
+        /// Completes the port probe started in OpenClient. A refused connection is reported here;
+        /// OpenClient then finds the probe socket not connected.
         /// </summary>
         private static void ConnectCallback1(IAsyncResult ar)
         {
@@ -254,10 +268,8 @@ namespace bradeTra.Avx
             Socket socket = null;
             try
             {
-                allDone.Set();
                 socket = ar.AsyncState as Socket;
                 socket.EndConnect(ar);
-                socket.Close();   // the probe only tests the port
             }
             catch (Exception oe)
             {
@@ -265,6 +277,7 @@ namespace bradeTra.Avx
                 if (Module1._showMessage == 1)
                     MessageBox.Show("ConnectCallback\n" + error.Message.ToString());
             }
+            allDone.Set();
             return;
         }
 
@@ -281,6 +294,8 @@ namespace bradeTra.Avx
             {
                 bool testOpenServer = false;
                 fullserverPipeName = null;
+                if (m_pipeFactory != null)
+                    m_pipeFactory.Abort();   // an earlier connection of this client
 
                 m_Callback = new Callbacks();
                 m_Callback.m_pClientUnmanagedAdress = procaddr1; // client side message callback
@@ -329,7 +344,11 @@ namespace bradeTra.Avx
                         {
                             AsyncCallback oCallback = new AsyncCallback(ConnectCallback1);
                             Socket testSocket = new Socket(AddressFamily.InterNetwork, SocketType.Stream, ProtocolType.Tcp);
-                            if (!testSocket.BeginConnect(endpoint.Uri.Host, port, oCallback, testSocket).AsyncWaitHandle.WaitOne(timeOut, true))
+                            allDone.Reset();
+                            testSocket.BeginConnect(endpoint.Uri.Host, port, oCallback, testSocket);
+                            bool portOpen = allDone.WaitOne(timeOut, true) && testSocket.Connected;
+                            testSocket.Close();   // the probe only tests the port
+                            if (!portOpen)
                             {
                                 ShowMessage("OpenClient-AsyncWait->WaitOne InterNetwork Socket failed\n");
                                 return false;
@@ -357,8 +376,8 @@ namespace bradeTra.Avx
                     }
                     catch (Exception ox)
                     {
-                        // A failed test call is only reported; OpenClient still returns true.
                         ShowMessage("OpenClient Server TestCall\n" + ox.Message.ToString());
+                        return false;
                     }
                 }
             }

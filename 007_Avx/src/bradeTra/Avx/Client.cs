@@ -30,7 +30,6 @@ namespace bradeTra.Avx
             try
             {
 
-                allDone.Set();
                 // Retrieve the socket from the state object.  
                 client = (Socket)ar.AsyncState;
                 // Complete the connection.  
@@ -42,6 +41,7 @@ namespace bradeTra.Avx
                 if (Module1._showMessage == 1)
                     MessageBox.Show("ConnectCallback\n" + ex.Message.ToString());
             }
+            allDone.Set();
         }
 
         public bool OpenClient(string serverIn, int port, string PipeNameIn, int timeOut, IntPtr procaddr1)
@@ -51,6 +51,8 @@ namespace bradeTra.Avx
             {
                 Boolean senByte = false;
                 connect = null;
+                if (m_pipeFactory != null)
+                    m_pipeFactory.Abort();   // an earlier connection of this client
                 m_Callback = new Callbacks();
                 m_Callback.m_pClientUnmanagedAdress = procaddr1;
                 NetNamedPipeBinding pipeBind = null;
@@ -97,7 +99,7 @@ namespace bradeTra.Avx
                 if (partsFound == 1)
                 {
                     tcpBind = new NetTcpBinding(SecurityMode.Transport);
-                    tcpBind.Security.Transport.ProtectionLevel = ProtectionLevel.None;
+                    tcpBind.Security.Transport.ProtectionLevel = ProtectionLevel.EncryptAndSign;
                     System.TimeSpan ts = new System.TimeSpan(24, 0, 0);
                     tcpBind.CloseTimeout = ts;
                    
@@ -118,9 +120,13 @@ namespace bradeTra.Avx
 
                             Socket socket = new Socket(AddressFamily.InterNetwork, SocketType.Stream, ProtocolType.Tcp);
 
-                            if (!socket.BeginConnect(serverIn, port, callback, socket).AsyncWaitHandle.WaitOne(timeOut, true))
+                            allDone.Reset();
+                            socket.BeginConnect(serverIn, port, callback, socket);
+                            Boolean portOpen = allDone.WaitOne(timeOut, true) && socket.Connected;
+                            socket.Close();
+                            if (!portOpen)
                             {
-                                //Timed Out==Cannot Open port
+                                //Timed Out or refused==Cannot Open port
                                 ShowMessage("OpenClient-AsyncWait->WaitOne InterNetwork Socket failed\n");
                                 return (false);
                             }
@@ -143,6 +149,7 @@ namespace bradeTra.Avx
                     }catch(Exception exa)
                     {
                         ShowMessage("OpenClient Server TestCall\n" + exa.Message.ToString());
+                        return (false);
                     }
                 }
             }

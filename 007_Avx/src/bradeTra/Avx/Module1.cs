@@ -20,7 +20,7 @@ internal partial class Module1
 		bool flag = false;
 		try
 		{
-			Process process = new Process();
+			using Process process = new Process();
 			process.StartInfo.FileName = prog;
 			process.StartInfo.Arguments = args;
 			process.StartInfo.UseShellExecute = false;

@@ -30,6 +30,8 @@ namespace bradeTra.Avx
             m_avxCmd = new AvxCommand();
             try
             {
+                if (m_host != null)
+                    m_host.Close();   // the host of an earlier call
                 m_avxCmd.m_pServerUnmanagedAdress1 = p1;
                 m_avxCmd.m_pServerUnmanagedAdress2 = p2;
                 m_avxCmd.m_pServerUnmanagedAdress3 = p3;
@@ -64,7 +66,7 @@ namespace bradeTra.Avx
                 if (partsFound == 1)
                 {
                     tcpBind = new NetTcpBinding(SecurityMode.Transport);
-                    tcpBind.Security.Transport.ProtectionLevel = ProtectionLevel.None;
+                    tcpBind.Security.Transport.ProtectionLevel = ProtectionLevel.EncryptAndSign;
                     System.TimeSpan ts = new System.TimeSpan(24, 0, 0);
                     tcpBind.CloseTimeout = ts;
                     ep = m_host.AddServiceEndpoint(typeof(IAvxCommand), tcpBind, PipeName);
@@ -80,6 +82,8 @@ namespace bradeTra.Avx
 
                 if (Module1._showMessage == 1)
                     MessageBox.Show(stringOut);
+                if (m_host != null)
+                    m_host.Abort();
                 return false;
             }
             return answer;
@@ -101,14 +105,23 @@ namespace bradeTra.Avx
                      
                 System.Runtime.InteropServices.Marshal.Copy(data, s, 0, memory);           
                 //we are using client offested Ids but such calls only have one client to process
-                //so stop searching once found
-                foreach (ClientCallBacks cb in m_avxCmd.m_ClientCallBacks)
+                //so stop searching once found; a copy of the list, as a service call may remove a client meanwhile
+                foreach (ClientCallBacks cb in m_avxCmd.m_ClientCallBacks.ToArray())
                 {
                     Int32 id = (Int32)cb.Id;
                     //if client Id sent = -99  send callback to all known clients
                     if ((id == clientId) || (clientId == -99))
                     {
-                        answer = cb.cb.MyCallbackFunction(ref s, id);
+                        try
+                        {
+                            answer = cb.cb.MyCallbackFunction(ref s, id);
+                        }
+                        catch (System.Exception exc) when (clientId == -99)
+                        {
+                            //a client that cannot be reached is skipped, the others still get it
+                            ShowMessage(exc.Message.ToString());
+                            continue;
+                        }
                         pnt = (IntPtr)cmd;
                         System.Runtime.InteropServices.Marshal.Copy(s, 0, pnt, memory);
                         if (clientId != -99)                            break;                          
