@@ -404,6 +404,7 @@ Public Class Form1
                 x = x & Environment.NewLine
                 x = x & ex.Message
                 MessageBox.Show(x, "WECO_OBJECTS")
+                myOleDbConnection.Open() ' the next rows are still updated
             End Try
         Next
 

@@ -95,11 +95,14 @@ Public Class ObjClassTests
     End Sub
 
     <Fact>
-    Sub SaveAndClose_WithAllHidden_WritesDashes()
+    Sub SaveAndClose_WithAllHidden_WritesDashes_AndARowThatFailsStopsNoOther()
+        m_db.Execute("CREATE TRIGGER gesperrt BEFORE UPDATE ON WECO_OBJECTS WHEN OLD.WECO_TABLE_NAME = 'DECKE' BEGIN SELECT RAISE(ABORT, 'gesperrt'); END")
         Start()
         m_run.Click("Button6")
         m_run.Click("Button1")
         Assert.Equal({"2", "--", "..."}, IO.File.ReadAllLines(ResultFile))
+        Assert.Equal({"True", "True", "True"}, m_db.Column("SELECT WECO_IS_HIDDEN FROM WECO_OBJECTS ORDER BY WECO_TABLE_NAME"))
+        Assert.Equal(1, m_run.Messages.Count)
     End Sub
 
     <Fact>
