@@ -155,7 +155,7 @@ LeaveTry:
                 If iPos >= 0 Then
                     sVal = sVal.Remove(iPos)
                 End If
-                indx = Convert.ToInt16(sVal)
+                indx = Convert.ToInt32(sVal)
             End If
             sVal = "Übergebene Zeichnungs ID"
             sVal = sVal + Convert.ToString(indx)

@@ -14,7 +14,7 @@ Public Class MicRefDescrTests
         IO.File.WriteAllLines(Dgn("B"), {Dgn("A") & vbTab & ""})
         Dim sql = "INSERT INTO SYVIRIO_DRAWING (SYVIRIO_DRW_ID, SYVIRIO_PATHNAME, SYVIRIO_DESCR1, SYVIRIO_DESCR2, SYVIRIO_ACT_USER) VALUES (?, ?, ?, ?, ?)"
         m_db.Execute(sql, 1, Dgn("A"), "Grundriss A", "Plan A", "")
-        m_db.Execute(sql, 2, Dgn("B"), "Schnitt B", "Plan B", "")
+        m_db.Execute(sql, 40002, Dgn("B"), "Schnitt B", "Plan B", "")
         m_db.Execute(sql, 3, Dgn("C"), "Ansicht C", "Plan C", "")
     End Sub
 
@@ -36,13 +36,13 @@ Public Class MicRefDescrTests
     End Function
 
     <Fact>
-    Sub Start_ListsDrawingsAndSelectsTheGivenOne()
-        Start(2, "SYVIRIO_DESCR1")
+    Sub Start_ListsDrawingsAndSelectsTheGivenOne_AlsoAnIdAbove32767()
+        Start(40002, "SYVIRIO_DESCR1")
         Dim grid = m_run.Control(Of DataGridView)("DataGridView1")
         Assert.Equal({Dgn("A"), Dgn("B"), Dgn("C")}, grid.Rows.Cast(Of DataGridViewRow).Select(Function(r) CStr(r.Cells(0).Value)))
         Assert.True(grid.Rows(1).Selected)
         Assert.Equal(Dgn("B"), m_run.Control(Of TextBox)("TextBox1").Text)
-        Assert.Contains("Übergebene Zeichnungs ID2", m_run.Control(Of RichTextBox)("RichTextBox1").Text)
+        Assert.Contains("Übergebene Zeichnungs ID40002", m_run.Control(Of RichTextBox)("RichTextBox1").Text)
         Assert.Empty(m_run.Messages)
     End Sub
 
