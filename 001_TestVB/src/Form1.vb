@@ -155,7 +155,7 @@ Public Class Form1
         p3.z = p4.z + dpart
 
         'Ausgabe des Bogens
-        m_wps.Draw.Arc(m_p1, p3, p)
+        m_wps.Draw.Arc(m_p1, p3, pNext)
 
     End Sub
 

@@ -213,8 +213,7 @@ Public Class WpsConnector
     End Function
     ''' <summary>
     ''' Asks the instance held in m_IfCom for two strings with cPROJECT and joins them into the
-    ''' label for the chooser buttons. It returns an empty string only if the first request throws
-    ''' here.
+    ''' label for the chooser buttons. It returns an empty string if a request fails.
     ''' </summary>
     Private Function DrwPath() As String
         Dim Result As String = ""
@@ -224,16 +223,15 @@ Public Class WpsConnector
             m_data.anzStr = 1
 
             m_data.StringValue1 = "ZEICHNDIR"
-            DoCommand()
+            If DoCommand() = -1 Then Return ""
             ' Copy the answer now, because the next request overwrites StringValue1 with its own
             ' key.
             Result = m_data.StringValue1
 
             m_data.StringValue1 = "ZEICHNUNG"
-            DoCommand()
-            ' VB does not escape backslashes, so this joins with two of them, e.g. "C:\Dwg" and
-            ' "A" give "C:\Dwg\\A".
-            Result = Result & "\\" & m_data.StringValue1
+            If DoCommand() = -1 Then Return ""
+            ' For example, "C:\Dwg" and "A" give "C:\Dwg\A".
+            Result = Result & "\" & m_data.StringValue1
 
         Catch ex As Exception
 
@@ -348,6 +346,7 @@ Public Class WpsConnector
                 If (form.buttonNr = 3) Then
                     m_IfCom = m_IfCom3
                 End If
+                form.Dispose()
 
             End If
         Catch ex As Exception

@@ -12,7 +12,7 @@ namespace velreVan
     public class DocumentConst
     {
         public const int SAVE = 127;
-        public const int DEACTIVATED = 129;
+        public const int DEACTIVATED = 128;
         public const int ACTIVATED = 129;
         public const int CREATED = 130;
         public const int AUTOSAVE = 131;
@@ -91,7 +91,10 @@ namespace velreVan
             Math = new solrevoMath();
 
             // This must run after the callback references are cleared, because the host can call
-            // back into the new object as soon as the constructor registers it.
+            // back into the new object as soon as the constructor registers it. The object of an
+            // earlier instance leaves the running object table first.
+            if (m_theComObj != null)
+                m_theComObj.Dispose();
             m_theComObj = new WpsCbFunc();
         }
 
@@ -710,6 +713,9 @@ namespace velreVan
                 [System.Runtime.InteropServices.DllImport("oleaut32.dll")]
                 public static extern int RegisterActiveObject([MarshalAs(UnmanagedType.IUnknown)] object punk, ref Guid rclsid, uint dwFlags, out int pdwRegister);
 
+                [System.Runtime.InteropServices.DllImport("oleaut32.dll")]
+                public static extern int RevokeActiveObject(int dwRegister, IntPtr pvReserved);
+
                 [System.Runtime.InteropServices.DllImport("Ole32.Dll")]
                 public static extern int CreateBindCtx(int reserved, out UCOMIBindCtx bindCtx);
             }
@@ -718,6 +724,9 @@ namespace velreVan
 
             public void Dispose()
             {
+                if (m_dwRegister != 0)
+                    Ole32.RevokeActiveObject(m_dwRegister, IntPtr.Zero);
+                m_dwRegister = 0;
             }
 
             public WpsCbFunc()

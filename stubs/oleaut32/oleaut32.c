@@ -1,6 +1,6 @@
 /* Stand-in for the Windows running object table of oleaut32.dll, for Mono on Linux (no COM).
    Built as liboleaut32.so beside the program that calls it: RegisterActiveObject keeps an
-   object under its CLSID, GetActiveObject hands it back. */
+   object under its CLSID, GetActiveObject hands it back, RevokeActiveObject takes it out. */
 #include <string.h>
 
 typedef struct { unsigned char b[16]; } CLSID;
@@ -54,4 +54,17 @@ int GetActiveObject(const CLSID *rclsid, void *reserved, IUnknown **ppunk)
         return S_OK;
     }
     return MK_E_UNAVAILABLE;
+}
+
+int RevokeActiveObject(int dwRegister, void *reserved)
+{
+    (void)reserved;
+    for (int i = 0; i < MAX_ENTRIES; i++) {
+        if (table[i].punk && table[i].cookie == dwRegister) {
+            table[i].punk->lpVtbl->Release(table[i].punk);
+            table[i].punk = 0;
+            return S_OK;
+        }
+    }
+    return E_INVALIDARG;
 }

@@ -66,8 +66,8 @@ Public Class TestVBTests
         Dim p As New ProgramRun(GetType(Test_VB.Form1).Assembly)
         m_run = p
         Dim chooser = p.WaitFor(Function() ProgramRun.OpenForm(GetType(solrevoWpsCom.Form1).Assembly))
-        Assert.Equal(m_dir & "/dwg1\\Plan1", chooser.Controls("Button1").Text)
-        Assert.Equal(m_dir & "/dwg2\\Plan2", chooser.Controls("Button2").Text)
+        Assert.Equal(m_dir & "/dwg1\Plan1", chooser.Controls("Button1").Text)
+        Assert.Equal(m_dir & "/dwg2\Plan2", chooser.Controls("Button2").Text)
         Assert.False(chooser.Controls("Button3").Visible)
         chooser.Invoke(Sub() CType(chooser.Controls("Button2"), Button).PerformClick())
         Assert.Equal("P2", Info(p, 1))
