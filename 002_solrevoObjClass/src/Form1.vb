@@ -332,9 +332,9 @@ Public Class Form1
         WriteTempData(2)
 
         Me.BindingContext(myDataSet, m_fillStr).EndCurrentEdit()
-        myOleDbConnection.Open()
         Try
             ' On failure the connection is closed and the method returns, leaving the form open.
+            myOleDbConnection.Open()
             myOleDbDataAdapter.Update(myDataSet, m_fillStr)
         Catch ex As Exception
             myOleDbConnection.Close()

@@ -222,7 +222,12 @@ CloseDataBase:
         Dim tmpRow As DataGridViewRow
         Dim myCommandBuilder As New OleDbCommandBuilder(myOleDbDataAdapter)
 
-        myOleDbConnection.Open()
+        Try
+            myOleDbConnection.Open()
+        Catch ex As Exception
+            MessageBox.Show(ex.Message, "Beim Öffnen der Datenbank ist ein Fehler aufgetreten.")
+            Return
+        End Try
 
         For Each tmpRow In DataGridView1.Rows
             chkStr = CStr(tmpRow.Cells(1).Value)
