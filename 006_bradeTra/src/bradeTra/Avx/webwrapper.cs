@@ -1,24 +1,11 @@
-using ZALNOLIA;
 using System;
-using System.IO;
-using System.IO.Pipes;
-using System.Net.Http;
 using System.Net.Sockets;
 using System.Threading;
-using System.Text.Json.Serialization;
-using System.Text.Json;
-using System.Runtime.Serialization.Json;
-using System.Linq;
-using System.Security.Principal;
-using System.Security.AccessControl;
-using System.Collections.Concurrent;
 using System.Windows.Forms;
 using System.Collections.Generic;
-using System.Net.WebSockets;
 using System.ServiceModel;
 using System.ServiceModel.Description;
 using System.Runtime.InteropServices;
-using System.Linq.Expressions;
 
 namespace bradeTra.Avx
 {
@@ -95,7 +82,7 @@ namespace bradeTra.Avx
             catch (Exception ex)
             {
                 string comma = "-", msg;
-                msg = ex.Message.ToString() + comma + UriName + comma + PipeName;
+                msg = ex.Message + comma + UriName + comma + PipeName;
                 if (Module1._showMessage == 1)
                     MessageBox.Show(msg);
                 if (m_host != null)
@@ -113,7 +100,7 @@ namespace bradeTra.Avx
             }
             catch (Exception ex)
             {
-                ShowMessage("CloseHost\n" + ex.Message.ToString());
+                ShowMessage("CloseHost\n" + ex.Message);
                 m_host.Abort();
             }
         }
@@ -149,7 +136,7 @@ namespace bradeTra.Avx
                         catch (Exception ex) when (clientId == -99)
                         {
                             // a broadcast skips a client that cannot be reached and goes on
-                            ShowMessage(ex.Message.ToString());
+                            ShowMessage(ex.Message);
                             continue;
                         }
                         pt = (IntPtr)cmd;
@@ -171,7 +158,7 @@ namespace bradeTra.Avx
             catch (Exception ex)
             {
                 string msg;
-                msg = ex.Message.ToString();
+                msg = ex.Message;
                 if (Module1._showMessage == 1)
                     MessageBox.Show(msg);
             }
@@ -225,7 +212,7 @@ namespace bradeTra.Avx
             catch (Exception ex)
             {
                 string msg;
-                msg = ex.Message.ToString();
+                msg = ex.Message;
                 if (Module1._showMessage == 1)
                     MessageBox.Show(msg);
             }
@@ -275,7 +262,7 @@ namespace bradeTra.Avx
             {
                 error = oe;
                 if (Module1._showMessage == 1)
-                    MessageBox.Show("ConnectCallback\n" + error.Message.ToString());
+                    MessageBox.Show("ConnectCallback\n" + error.Message);
             }
             allDone.Set();
             return;
@@ -293,15 +280,11 @@ namespace bradeTra.Avx
             try
             {
                 bool testOpenServer = false;
-                fullserverPipeName = null;
                 if (m_pipeFactory != null)
                     m_pipeFactory.Abort();   // an earlier connection of this client
 
                 m_Callback = new Callbacks();
                 m_Callback.m_pClientUnmanagedAdress = procaddr1; // client side message callback
-                binding1 = null;
-                binding2 = null;
-                endpoint = null;
 
                 // A negative timeout means "also make a test call", and its absolute value is then
                 // used as the timeout.
@@ -315,8 +298,7 @@ namespace bradeTra.Avx
                 if (port > 0)
                 {
                     fullserverPipeName = serverIn + ":";
-                    int jj = port;
-                    fullserverPipeName = fullserverPipeName + jj.ToString();
+                    fullserverPipeName = fullserverPipeName + port.ToString();
                 }
                 fullserverPipeName = fullserverPipeName + PipeNameIn;
                 endpoint = new EndpointAddress(fullserverPipeName);
@@ -356,7 +338,7 @@ namespace bradeTra.Avx
                         }
                         catch (Exception oe)
                         {
-                            ShowMessage("OpenClient-AsyncWait Test for OpenPort\n" + oe.Message.ToString());
+                            ShowMessage("OpenClient-AsyncWait Test for OpenPort\n" + oe.Message);
                             return false;
                         }
                     }
@@ -376,7 +358,7 @@ namespace bradeTra.Avx
                     }
                     catch (Exception ox)
                     {
-                        ShowMessage("OpenClient Server TestCall\n" + ox.Message.ToString());
+                        ShowMessage("OpenClient Server TestCall\n" + ox.Message);
                         return false;
                     }
                 }
@@ -384,7 +366,7 @@ namespace bradeTra.Avx
             catch (Exception ex)
             {
                 string msg;
-                msg = "OpenClient\n" + ex.Message.ToString();
+                msg = "OpenClient\n" + ex.Message;
                 if (Module1._showMessage == 1)
                     MessageBox.Show(msg);
                 return false;
@@ -412,7 +394,7 @@ namespace bradeTra.Avx
             catch (Exception ex)
             {
                 string msg;
-                msg = ex.Message.ToString();
+                msg = ex.Message;
                 if (Module1._showMessage == 1)
                     MessageBox.Show(msg);
                 return -1000;
@@ -430,7 +412,7 @@ namespace bradeTra.Avx
             }
             catch (Exception ex)
             {
-                ShowMessage("CloseClient\n" + ex.Message.ToString());
+                ShowMessage("CloseClient\n" + ex.Message);
                 if (m_pipeFactory != null)
                     m_pipeFactory.Abort();
             }
@@ -447,7 +429,7 @@ namespace bradeTra.Avx
             catch (Exception ex)
             {
                 string msg;
-                msg = ex.Message.ToString();
+                msg = ex.Message;
                 if (Module1._showMessage == 1)
                     MessageBox.Show(msg);
                 return -1;

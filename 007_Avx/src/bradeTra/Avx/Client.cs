@@ -39,7 +39,7 @@ namespace bradeTra.Avx
             {
                 ex = e;
                 if (Module1._showMessage == 1)
-                    MessageBox.Show("ConnectCallback\n" + ex.Message.ToString());
+                    MessageBox.Show("ConnectCallback\n" + ex.Message);
             }
             allDone.Set();
         }
@@ -49,7 +49,7 @@ namespace bradeTra.Avx
             string connect;
             try
             {
-                Boolean senByte = false;
+                Boolean testOpenServer = false;
                 connect = null;
                 if (m_pipeFactory != null)
                     m_pipeFactory.Abort();   // an earlier connection of this client
@@ -61,7 +61,7 @@ namespace bradeTra.Avx
 
                 if (timeOut < 0)
                 {
-                    senByte = true;
+                    testOpenServer = true;
                     timeOut = System.Math.Abs(timeOut);
                 }
 
@@ -70,8 +70,7 @@ namespace bradeTra.Avx
                 if (port > 0)
                 {
                     connect = serverIn + ":";
-                    int val = (int)port;
-                    connect = connect + val.ToString();
+                    connect = connect + port.ToString();
                 }
                 connect = connect + PipeNameIn;
 
@@ -133,7 +132,7 @@ namespace bradeTra.Avx
                         }
                         catch (Exception e)
                         {
-                            ShowMessage("OpenClient-AsyncWait Test for OpenPort\n" + e.Message.ToString());
+                            ShowMessage("OpenClient-AsyncWait Test for OpenPort\n" + e.Message);
                             return (false);
                         }
                     }
@@ -141,21 +140,21 @@ namespace bradeTra.Avx
                 }
 
                 m_pipeProxy = m_pipeFactory.CreateChannel();
-                if (senByte == true)
+                if (testOpenServer == true)
                 { 
                     try
                     {
                         m_pipeProxy.ServerTestCall();
                     }catch(Exception exa)
                     {
-                        ShowMessage("OpenClient Server TestCall\n" + exa.Message.ToString());
+                        ShowMessage("OpenClient Server TestCall\n" + exa.Message);
                         return (false);
                     }
                 }
             }
             catch (Exception ex)
             {
-                string str = "OpenClient\n" + ex.Message.ToString();
+                string str = "OpenClient\n" + ex.Message;
                 if (Module1._showMessage == 1)
                     MessageBox.Show(str);
                 return false;
@@ -183,7 +182,7 @@ namespace bradeTra.Avx
             }
             catch (Exception exl)
             {
-                System.String str = exl.Message.ToString();
+                System.String str = exl.Message;
                 if (Module1._showMessage == 1)
                     MessageBox.Show(str);
                 return (-1000);
@@ -200,7 +199,7 @@ namespace bradeTra.Avx
             }
             catch (System.Exception ex)
             {
-                string str = ex.Message.ToString();
+                string str = ex.Message;
                 if (Module1._showMessage == 1)
                     MessageBox.Show(str);
                 serverId = -1;

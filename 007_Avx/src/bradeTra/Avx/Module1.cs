@@ -35,7 +35,7 @@ internal partial class Module1
 			if (_showMessage == 1)
 			{
 				// Shown only when _showMessage is exactly 1.
-				System.Windows.Forms.MessageBox.Show(prog + args + "\n" + ex.Message.ToString());
+				System.Windows.Forms.MessageBox.Show(prog + args + "\n" + ex.Message);
 			}
 		}
 		return flag;
@@ -179,7 +179,7 @@ namespace bradeTra.Avx
 				result = -1000;
 				if (Module1._showMessage == 1)
 				{
-					System.Windows.Forms.MessageBox.Show(ex.Message.ToString());
+					System.Windows.Forms.MessageBox.Show(ex.Message);
 				}
 			}
 			return result;
@@ -236,8 +236,6 @@ namespace bradeTra.Avx
 			int result;
 			try
 			{
-				myAvxCallback = null;
-				intPtr = default(IntPtr);
 				// Slots 0 and 1 both map to the first native callback; any slot outside 0 to 6
 				// returns -1000 without calling native code.
 				switch (serverSlot)
@@ -275,7 +273,7 @@ namespace bradeTra.Avx
 				result = -1000;
 				if (Module1._showMessage == 1)
 				{
-					System.Windows.Forms.MessageBox.Show(ex.Message.ToString());
+					System.Windows.Forms.MessageBox.Show(ex.Message);
 				}
 			}
 			return result;
@@ -302,7 +300,7 @@ namespace bradeTra.Avx
 			{
 				if (Module1._showMessage == 1)
 				{
-					System.Windows.Forms.MessageBox.Show(ex.Message.ToString());
+					System.Windows.Forms.MessageBox.Show(ex.Message);
 				}
 			}
 			return num;

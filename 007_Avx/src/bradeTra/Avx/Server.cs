@@ -78,7 +78,7 @@ namespace bradeTra.Avx
             catch (System.Exception ex)
             {
                 System.String seperator = "-";
-                System.String stringOut = ex.Message.ToString() + seperator + UriName + seperator + PipeName;
+                System.String stringOut = ex.Message + seperator + UriName + seperator + PipeName;
 
                 if (Module1._showMessage == 1)
                     MessageBox.Show(stringOut);
@@ -119,7 +119,7 @@ namespace bradeTra.Avx
                         catch (System.Exception exc) when (clientId == -99)
                         {
                             //a client that cannot be reached is skipped, the others still get it
-                            ShowMessage(exc.Message.ToString());
+                            ShowMessage(exc.Message);
                             continue;
                         }
                         pnt = (IntPtr)cmd;
@@ -132,7 +132,7 @@ namespace bradeTra.Avx
             }
             catch (System.Exception exl)
             {
-                System.String str = exl.Message.ToString();
+                System.String str = exl.Message;
                 if (Module1._showMessage == 1)
                     MessageBox.Show(str);
             }
