@@ -27,7 +27,7 @@ Public Const cWRITELN = 32
 Public Const cLINE = 40
 Public Const cCIRCLE = 41
 Public Const cARC = 42
-Public Const CARCDD = 44
+Public Const cARCDD = 44
 
 Public Const cCIRCLEDD = 45
 
@@ -245,12 +245,6 @@ Public Class WpsConnector
     ''' </summary>
     Public Function Init() As Boolean
         m_data = New wpsData
-        m_data.action = (m_data.prognr = m_data.anzStr) = 0
-        m_data.IntValue1 = ((m_data.IntValue2 = m_data.IntValue4) = m_data.IntValue5) = m_data.IntValue6 = 0
-        m_data.DoubleValue1 = ((m_data.DoubleValue2 = m_data.DoubleValue3) = m_data.DoubleValue4) = m_data.DoubleValue6 = 0#
-        m_data.DoubleValue7 = ((m_data.DoubleValue8 = m_data.DoubleValue9) = m_data.DoubleValue10) = m_data.DoubleValue11 = 0#
-        m_data.DoubleValue12 = ((m_data.DoubleValue13 = m_data.DoubleValue14) = m_data.DoubleValue15) = m_data.DoubleValue16 = 0#
-        m_data.DoubleValue17 = 0#
 
         m_data.StringValue1 = ""
         m_data.StringValue2 = ""
@@ -263,9 +257,9 @@ Public Class WpsConnector
         Dim ts1 As String = ""
         Dim ts2 As String = ""
         Dim ts3 As String = ""
+        t1 = 0
         t2 = 0
         t3 = 0
-        t1 = 0
         Dim anzahl As Integer = 0
         Try
             ' CreateObject throws when no instance answers to this ProgID, and the Catch
@@ -276,40 +270,39 @@ Public Class WpsConnector
             ' calls through m_IfCom.
             m_IfCom = m_IfCom1
             ts1 = DrwPath()
-            ' t2 marks Application1, t3 marks Application2 and t1 marks Application3; the button
-            ' code below keeps this pairing, so Button1 always shows ts1.
-            t2 = 1
+            ' t1 to t3 mark Application1 to 3, and Button1 to 3 show ts1 to ts3.
+            t1 = 1
         Catch ex As Exception
-            t2 = 0
+            t1 = 0
         End Try
 
         Try
             m_IfCom2 = CreateObject("DortetorSolrevo.Application2")
             m_IfCom = m_IfCom2
             ts2 = DrwPath()
-            t3 = 1
+            t2 = 1
         Catch ex As Exception
-            t3 = 0
+            t2 = 0
         End Try
 
         Try
             m_IfCom3 = CreateObject("DortetorSolrevo.Application3")
             m_IfCom = m_IfCom3
             ts3 = DrwPath()
-            t1 = 1
+            t3 = 1
         Catch ex As Exception
-            t1 = 0
+            t3 = 0
 
         End Try
 
         Try
-            If t2 = 0 And t3 = 0 And t1 = 0 Then
+            If t1 = 0 And t2 = 0 And t3 = 0 Then
                 MsgBox("NO dortetor CAD Server running")
                 Return False
             End If
+            If t1 = 1 Then anzahl = anzahl + 1
             If t2 = 1 Then anzahl = anzahl + 1
             If t3 = 1 Then anzahl = anzahl + 1
-            If t1 = 1 Then anzahl = anzahl + 1
 
 
             ' With exactly one instance running there is no dialog, since m_IfCom already points
@@ -317,17 +310,17 @@ Public Class WpsConnector
             If anzahl > 1 Then
 
                 Dim form As Form1 = New Form1
-                If t2 = 1 Then
+                If t1 = 1 Then
 
                     form.Button1.Text = ts1
                     form.Button1.Show()
                 End If
-                If t3 = 1 Then
+                If t2 = 1 Then
 
                     form.Button2.Text = ts2
                     form.Button2.Show()
                 End If
-                If t1 = 1 Then
+                If t3 = 1 Then
 
                     form.Button3.Text = ts3
                     form.Button3.Show()
