@@ -1,6 +1,7 @@
 using System;
 using System.Runtime.InteropServices;
 using System.Runtime.InteropServices.ComTypes;
+using solrevoWpsCom;
 using solrevoWpsCom.solrevoWpsComIf;
 
 namespace velreVan
@@ -127,14 +128,14 @@ namespace velreVan
             }
 
             // prognr, action and anzStr are set on every call. anzStr is the number of string
-            // slots (s1, s2) that carry input.
+            // slots (StringValue1, StringValue2) that carry input.
             wps.m_data.prognr = 0;
-            wps.m_data.action = 954;
+            wps.m_data.action = WPSCONST.cRUN_ART_COMMAND;
             wps.m_data.anzStr = 2;
             wps.m_data.StringValue1 = prog;
             wps.m_data.StringValue2 = command;
             wps.DoCommand();
-            // The host's result comes back in i1, not from the DoCommand return value.
+            // The host's result comes back in IntValue1, not from the DoCommand return value.
             return (wps.m_data.IntValue1);
         }
         //
@@ -163,9 +164,9 @@ namespace velreVan
                 return;
             }
             wps.m_data.prognr = 0;
-            wps.m_data.action = 329;
+            wps.m_data.action = WPSCONST.cGetPoint;
             wps.m_data.anzStr = 1;
-            // Unlike StartGetPoint, i2 is 1 here, and i1 is always 1.
+            // Unlike StartGetPoint, IntValue2 is 1 here, and IntValue1 is always 1.
             wps.m_data.IntValue1 = 1;
             wps.m_data.IntValue2 = 1;
             wps.m_data.StringValue1 = message;
@@ -193,9 +194,9 @@ namespace velreVan
                 return;
             }
             wps.m_data.prognr = 0;
-            wps.m_data.action = 329;
+            wps.m_data.action = WPSCONST.cGetPoint;
             wps.m_data.anzStr = 1;
-            // firstpoint is sent as i1 = 1 or 0.
+            // firstpoint is sent as IntValue1 = 1 or 0.
             if (firstpoint)
             {
                 wps.m_data.IntValue1 = 1;
@@ -217,7 +218,7 @@ namespace velreVan
                 return;
             }
             wps.m_data.prognr = 0;
-            wps.m_data.action = 331;
+            wps.m_data.action = WPSCONST.cDEFAULT_COMMAND;
             wps.m_data.anzStr = 0;
             // The point and reset callbacks are cleared only when the host is initialised. The
             // dynamic callback is left as it is.
@@ -252,16 +253,16 @@ namespace velreVan
                     return (p2);
                 }
                 wps.m_data.prognr = 0;
-                wps.m_data.action = 312;
+                wps.m_data.action = WPSCONST.cPOLAR;
                 wps.m_data.anzStr = 0;
-                // d1..d3 carry the input point and come back overwritten with the result point.
+                // DoubleValue1..3 carry the input point and come back overwritten with the result point.
                 wps.m_data.DoubleValue1 = p1.x;
                 wps.m_data.DoubleValue2 = p1.y;
                 wps.m_data.DoubleValue3 = p1.z;
                 wps.m_data.DoubleValue4 = win;
                 wps.m_data.DoubleValue5 = abst;
                 wps.DoCommand();
-                // The result is read back from the same d1..d3 slots that held the input.
+                // The result is read back from the same DoubleValue1..3 slots that held the input.
                 p2.x = wps.m_data.DoubleValue1;
                 p2.y = wps.m_data.DoubleValue2;
                 p2.z = wps.m_data.DoubleValue3;
@@ -274,9 +275,9 @@ namespace velreVan
                     return (0);
                 }
                 wps.m_data.prognr = 0;
-                wps.m_data.action = 311;
+                wps.m_data.action = WPSCONST.cDISTANCE;
                 wps.m_data.anzStr = 0;
-                // With dist3D true, i1 = 1 and z takes part. Otherwise i1 = 0.
+                // With dist3D true, IntValue1 = 1 and z takes part. Otherwise IntValue1 = 0.
                 if (dist3D)
                 {
                     wps.m_data.IntValue1 = 1;
@@ -302,7 +303,7 @@ namespace velreVan
                     return (0);
                 }
                 wps.m_data.prognr = 0;
-                wps.m_data.action = 310;
+                wps.m_data.action = WPSCONST.cANGLE;
                 wps.m_data.anzStr = 0;
                 wps.m_data.DoubleValue1 = p1.x;
                 wps.m_data.DoubleValue2 = p1.y;
@@ -311,7 +312,7 @@ namespace velreVan
                 wps.m_data.DoubleValue5 = p2.y;
                 wps.m_data.DoubleValue6 = p2.z;
                 wps.DoCommand();
-                // The angle comes back in d1, overwriting the x of p1 that was sent.
+                // The angle comes back in DoubleValue1, overwriting the x of p1 that was sent.
                 return (wps.m_data.DoubleValue1);
             }
         }
@@ -334,7 +335,7 @@ namespace velreVan
                     return ("");
                 }
                 wps.m_data.prognr = 0;
-                wps.m_data.action = 418;
+                wps.m_data.action = WPSCONST.cPROJECT;
                 wps.m_data.anzStr = 1;
                 wps.m_data.StringValue1 = whichData;
                 wps.DoCommand();
@@ -353,7 +354,7 @@ namespace velreVan
                     return (-1);
                 }
                 wps.m_data.prognr = 0;
-                wps.m_data.action = 330;
+                wps.m_data.action = WPSCONST.cGETINPUTFAK;
                 wps.m_data.anzStr = 0;
                 wps.DoCommand();
                 return (wps.m_data.DoubleValue1);
@@ -370,11 +371,11 @@ namespace velreVan
                     return (-1);
                 }
                 wps.m_data.prognr = 0;
-                wps.m_data.action = 412;
+                wps.m_data.action = WPSCONST.cGSL_TYPE;
                 wps.m_data.anzStr = 0;
                 wps.m_data.IntValue1 = lt;
                 wps.DoCommand();
-                // All these setters return whatever the host leaves in i1. The -1 above is
+                // All these setters return whatever the host leaves in IntValue1. The -1 above is
                 // produced only locally.
                 return (wps.m_data.IntValue1);
             }
@@ -388,7 +389,7 @@ namespace velreVan
                     return (-1);
                 }
                 wps.m_data.prognr = 0;
-                wps.m_data.action = 411;
+                wps.m_data.action = WPSCONST.cGSL_WEIGHT;
                 wps.m_data.anzStr = 0;
                 wps.m_data.IntValue1 = wt;
                 wps.DoCommand();
@@ -404,7 +405,7 @@ namespace velreVan
                     return (-1);
                 }
                 wps.m_data.prognr = 0;
-                wps.m_data.action = 414;
+                wps.m_data.action = WPSCONST.cGST_WEIGHT;
                 wps.m_data.anzStr = 0;
                 wps.m_data.IntValue1 = wt;
                 wps.DoCommand();
@@ -420,7 +421,7 @@ namespace velreVan
                     return (-1);
                 }
                 wps.m_data.prognr = 0;
-                wps.m_data.action = 419;
+                wps.m_data.action = WPSCONST.cGST_JUSTIFY;
                 wps.m_data.anzStr = 0;
                 wps.m_data.IntValue1 = val;
                 wps.DoCommand();
@@ -436,9 +437,9 @@ namespace velreVan
                     return (-1);
                 }
                 wps.m_data.prognr = 0;
-                wps.m_data.action = 407;
+                wps.m_data.action = WPSCONST.cGST_HEIGHT;
                 wps.m_data.anzStr = 0;
-                // The input goes in d1, but the result is read from i1.
+                // The input goes in DoubleValue1, but the result is read from IntValue1.
                 wps.m_data.DoubleValue1 = val;
                 wps.DoCommand();
                 return (wps.m_data.IntValue1);
@@ -453,7 +454,7 @@ namespace velreVan
                     return (-1);
                 }
                 wps.m_data.prognr = 0;
-                wps.m_data.action = 436;
+                wps.m_data.action = WPSCONST.cGST_TEXTFAK;
                 wps.m_data.anzStr = 0;
                 wps.m_data.DoubleValue1 = val;
                 wps.DoCommand();
@@ -469,7 +470,7 @@ namespace velreVan
                     return (-1);
                 }
                 wps.m_data.prognr = 0;
-                wps.m_data.action = 408;
+                wps.m_data.action = WPSCONST.cGST_ROTATION;
                 wps.m_data.anzStr = 0;
                 wps.m_data.DoubleValue1 = val;
                 wps.DoCommand();
@@ -485,7 +486,7 @@ namespace velreVan
                     return (-1);
                 }
                 wps.m_data.prognr = 0;
-                wps.m_data.action = 401;
+                wps.m_data.action = WPSCONST.cSETCOLOR;
                 wps.m_data.anzStr = 0;
                 wps.m_data.IntValue1 = color;
                 wps.DoCommand();
@@ -501,7 +502,7 @@ namespace velreVan
                     return (-1);
                 }
                 wps.m_data.prognr = 0;
-                wps.m_data.action = 409;
+                wps.m_data.action = WPSCONST.cGST_COLOR;
                 wps.m_data.anzStr = 0;
                 wps.m_data.IntValue1 = color;
                 wps.DoCommand();
@@ -518,11 +519,11 @@ namespace velreVan
                     return (- 1);
                 }
                 wps.m_data.prognr = 0;
-                wps.m_data.action = 402;
+                wps.m_data.action = WPSCONST.cSETLAYER;
                 wps.m_data.anzStr = 1;
                 wps.m_data.IntValue1 = levelnr;
                 wps.m_data.StringValue1 = layer;
-                // Unlike the other setters, this returns the DoCommand result instead of i1.
+                // Unlike the other setters, this returns the DoCommand result instead of IntValue1.
                 result = wps.DoCommand();
                 return (result);
             }
@@ -545,7 +546,7 @@ namespace velreVan
                     return;
                 }
                 wps.m_data.prognr = 0;
-                wps.m_data.action = 328;
+                wps.m_data.action = WPSCONST.cRedraw;
                 wps.m_data.anzStr = 0;
                 wps.DoCommand();
             }
@@ -560,7 +561,7 @@ namespace velreVan
                     return (-1);
                 }
                 wps.m_data.prognr = 0;
-                wps.m_data.action = 40;
+                wps.m_data.action = WPSCONST.cLINE;
                 wps.m_data.anzStr = 0;
                 wps.m_data.DoubleValue1 = p1.x;
                 wps.m_data.DoubleValue2 = p1.y;
@@ -583,7 +584,7 @@ namespace velreVan
                     return (-1);
                 }
                 wps.m_data.prognr = 0;
-                wps.m_data.action = 410;
+                wps.m_data.action = WPSCONST.cTEXT;
                 wps.m_data.anzStr = 1;
                 wps.m_data.DoubleValue1 = p1.x;
                 wps.m_data.DoubleValue2 = p1.y;
@@ -603,7 +604,7 @@ namespace velreVan
                     return (-1);
                 }
                 wps.m_data.prognr = 0;
-                wps.m_data.action = 41;
+                wps.m_data.action = WPSCONST.cCIRCLE;
                 wps.m_data.anzStr = 0;
                 wps.m_data.DoubleValue1 = p1.x;
                 wps.m_data.DoubleValue2 = p1.y;
@@ -624,9 +625,9 @@ namespace velreVan
                     return (-1);
                 }
                 wps.m_data.prognr = 0;
-                // p1 is sent first in d1..d3, then p2 in d4..d6 and p3 in d7..d9. The order must
-                // match what the host expects for action 45.
-                wps.m_data.action = 45;
+                // p1 is sent first in DoubleValue1..3, then p2 in 4..6 and p3 in 7..9. The order must
+                // match what the host expects for cCIRCLEDD.
+                wps.m_data.action = WPSCONST.cCIRCLEDD;
                 wps.m_data.anzStr = 0;
                 wps.m_data.DoubleValue1 = p1.x;
                 wps.m_data.DoubleValue2 = p1.y;
@@ -653,7 +654,7 @@ namespace velreVan
                     return (-1);
                 }
                 wps.m_data.prognr = 0;
-                wps.m_data.action = 42;
+                wps.m_data.action = WPSCONST.cARC;
                 wps.m_data.anzStr = 0;
                 wps.m_data.DoubleValue1 = p1.x;
                 wps.m_data.DoubleValue2 = p1.y;
@@ -679,7 +680,7 @@ namespace velreVan
                 }
                 wps.m_data.prognr = 0;
                 // This uses the same slot layout as the three-point Circle: p1, then p2, then p3.
-                wps.m_data.action = 44;
+                wps.m_data.action = WPSCONST.cARCDD;
                 wps.m_data.anzStr = 0;
                 wps.m_data.DoubleValue1 = p1.x;
                 wps.m_data.DoubleValue2 = p1.y;
