@@ -320,8 +320,8 @@ Public Class Form1
         Dim x As String
         Dim odbCommand As OleDbCommand = New OleDbCommand
         Dim odbCommandBuilder As OleDbCommandBuilder = New OleDbCommandBuilder(myOleDbDataAdapter)
-        Dim pos As Integer
-        Dim auchp As Integer
+        Dim lastChar As Integer
+        Dim lastIndex As Integer
 
         Dim s As String = m_connStr.ToUpper
         ' When the SQL Server provider is used, the hidden value is written in quotes.
@@ -351,11 +351,11 @@ Public Class Form1
             Try
                 ' A trailing NUL character is removed from the name. Names of one character are
                 ' left as they are.
-                auchp = tableName.Length - 1
-                If auchp > 0 Then
-                    pos = Asc(tableName.Chars(auchp))
-                    If pos = 0 Then
-                        tableName = tableName.Remove(auchp, 1)
+                lastIndex = tableName.Length - 1
+                If lastIndex > 0 Then
+                    lastChar = Asc(tableName.Chars(lastIndex))
+                    If lastChar = 0 Then
+                        tableName = tableName.Remove(lastIndex, 1)
                     End If
                 End If
 

@@ -183,8 +183,8 @@ LeaveTry:
     ''' </summary>
     Private Sub DataGridView1_CellEnter(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs) Handles DataGridView1.CellEnter
         'initiale Aufruf nach fillData zur Initialisierung
-        Dim iCurrmRow As Integer = e.RowIndex.ToString
-        Dim F1 As String = DataGridView1.Rows.Item(iCurrmRow).Cells(0).Value
+        Dim iCurrRow As Integer = e.RowIndex
+        Dim F1 As String = DataGridView1.Rows.Item(iCurrRow).Cells(0).Value
         TextBox1.Text = F1
         Me.ListBox1.Items.Clear()
 
@@ -348,8 +348,8 @@ LeaveTry:
         objMStationApplication.StopBusyCursor()
         objDesignFile.Save()
 
-        Dim cdqutil2 = objMStationApplication.CadInputQueue
-        cdqutil2.SendKeyin("mdl load solrevoRefUpdate")
+        Dim inputQueue = objMStationApplication.CadInputQueue
+        inputQueue.SendKeyin("mdl load solrevoRefUpdate")
 
         ' If any file was active at the start, MicroStation stays open with the processed drawing.
         ' Otherwise the drawing is closed and MicroStation quits.
