@@ -185,23 +185,22 @@ namespace bradeTra.Avx
                     // now populate the callback structure
                     ClientCallBacks oCb = m_avxCmd.m_ClientCallBacks[action];
                     IntPtr ptr = Marshal.StringToHGlobalAnsi(oCb.User);
-                    sbyte* ss = (sbyte*)ptr;
-                    sbyte* oo = ss;
-                    // The offset is chosen so that each source address plus sz lands at cmd+40,
-                    // which copies the ANSI user name, terminator included, to offset 40 of cmd;
-                    // a longer name is cut at 511 bytes, the room left in the 552-byte block.
-                    nint sz = (nint)cmd - (nint)ss + 40;
-                    sbyte ll;
+                    sbyte* source = (sbyte*)ptr;
+                    sbyte* cursor = source;
+                    // The distance is chosen so that each source address plus distance lands at
+                    // cmd+40, which copies the ANSI user name, terminator included, to offset 40 of
+                    // cmd; a longer name is cut at 511 bytes, the room left in the 552-byte block.
+                    nint distance = (nint)cmd - (nint)source + 40;
+                    sbyte ch;
                     do
                     {
-                        ll = (oo - ss < 552 - 40 - 1) ? *oo : (sbyte)0;
-                        *(sbyte*)(sz + (nint)oo) = ll;
-                        oo++;
-                    } while (ll != 0);
-                    IntPtr poo = (IntPtr)ss;
+                        ch = (cursor - source < 552 - 40 - 1) ? *cursor : (sbyte)0;
+                        *(sbyte*)(distance + (nint)cursor) = ch;
+                        cursor++;
+                    } while (ch != 0);
                     // The unmanaged copy is freed only on the normal path; an exception in the
                     // copy loop skips this.
-                    Marshal.FreeHGlobal(poo);
+                    Marshal.FreeHGlobal(ptr);
 
                     // assign struct values
                     *(int*)((nint)cmd + 4) = oCb.Id;
