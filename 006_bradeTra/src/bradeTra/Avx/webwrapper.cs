@@ -52,9 +52,9 @@ namespace bradeTra.Avx
                 ServiceEndpoint ep = null;
                 // Module1.IsNetTcpUri selects the transport: 0 gives a named pipe, 1 gives TCP; any other
                 // value adds no endpoint and Open is still attempted.
-                int SetLocation = Module1.IsNetTcpUri(UriName);
+                int isNetTcp = Module1.IsNetTcpUri(UriName);
 
-                if (SetLocation == 0) //local
+                if (isNetTcp == 0) //local
                 {
                     binding1 = new NetNamedPipeBinding();
                     binding1.Security.Mode = NetNamedPipeSecurityMode.Transport;
@@ -65,7 +65,7 @@ namespace bradeTra.Avx
                     binding1.CloseTimeout = closetimeout;
                     ep = m_host.AddServiceEndpoint(typeof(IAvxCommand), binding1, PipeName);
                 }
-                else if (SetLocation == 1) //network
+                else if (isNetTcp == 1) //network
                 {
                     binding2 = new NetTcpBinding(SecurityMode.Transport);
                     binding2.Security.Transport.ProtectionLevel = System.Net.Security.ProtectionLevel.EncryptAndSign;
@@ -274,7 +274,7 @@ namespace bradeTra.Avx
             NetNamedPipeBinding binding1 = null;
             NetTcpBinding binding2 = null;
             EndpointAddress endpoint = null;
-            int i;
+            int isNetTcp;
 
             try
             {
@@ -301,8 +301,8 @@ namespace bradeTra.Avx
                 }
                 fullserverPipeName = fullserverPipeName + PipeNameIn;
                 endpoint = new EndpointAddress(fullserverPipeName);
-                i = Module1.IsNetTcpUri(fullserverPipeName);
-                if (i == 0) // GLOBAL (this computer)
+                isNetTcp = Module1.IsNetTcpUri(fullserverPipeName);
+                if (isNetTcp == 0) // GLOBAL (this computer)
                 {
                     binding1 = new NetNamedPipeBinding();
                     binding1.Security.Mode = NetNamedPipeSecurityMode.Transport;
@@ -311,7 +311,7 @@ namespace bradeTra.Avx
                     binding1.CloseTimeout = closetimeout;
                     m_pipeFactory = new DuplexChannelFactory<IAvxCommand>(m_Callback, binding1, endpoint);
                 }
-                else if (i == 1) // NETWORK
+                else if (isNetTcp == 1) // NETWORK
                 {
                     binding2 = new NetTcpBinding(SecurityMode.Transport);
                     binding2.Security.Transport.ProtectionLevel = System.Net.Security.ProtectionLevel.EncryptAndSign;

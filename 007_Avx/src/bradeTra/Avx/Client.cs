@@ -76,9 +76,9 @@ namespace bradeTra.Avx
 
                 endPoint = new EndpointAddress(connect);
 
-                int partsFound = Module1.IsNetTcpUri(connect);
+                int isNetTcp = Module1.IsNetTcpUri(connect);
 
-                if (partsFound == 0)
+                if (isNetTcp == 0)
                 {
                     pipeBind = new NetNamedPipeBinding();
                     // this allows unmanaged addresses to be pass
@@ -95,7 +95,7 @@ namespace bradeTra.Avx
                         endPoint);
                 }
                 else
-                if (partsFound == 1)
+                if (isNetTcp == 1)
                 {
                     tcpBind = new NetTcpBinding(SecurityMode.Transport);
                     tcpBind.Security.Transport.ProtectionLevel = ProtectionLevel.EncryptAndSign;
@@ -164,20 +164,20 @@ namespace bradeTra.Avx
 
         unsafe public int CallServer(IntPtr data, solrevo_WcfCallbackStruct* cmd,int serverSlot)
         {
-            Byte[] s = null;
+            Byte[] values = null;
             try
             {
 
                 IntPtr pnt;
                 Int32 memory = 552;
 
-                s = new Byte[memory];
+                values = new Byte[memory];
                 
-                System.Runtime.InteropServices.Marshal.Copy(data, s, 0, memory);
+                System.Runtime.InteropServices.Marshal.Copy(data, values, 0, memory);
 
-                Int32 answer = m_pipeProxy.ServerAction(ref s, serverSlot);
+                Int32 answer = m_pipeProxy.ServerAction(ref values, serverSlot);
                 pnt = (IntPtr)cmd;
-                System.Runtime.InteropServices.Marshal.Copy(s, 0, pnt, memory);
+                System.Runtime.InteropServices.Marshal.Copy(values, 0, pnt, memory);
                 return (answer);
             }
             catch (Exception exl)

@@ -46,9 +46,9 @@ namespace bradeTra.Avx
                 Uri[] base1 = { new Uri(UriName + "/" + PipeName) };
                 m_host = new ServiceHost(m_avxCmd,base1);
 
-                int partsFound = Module1.IsNetTcpUri(UriName);
+                int isNetTcp = Module1.IsNetTcpUri(UriName);
 
-                if (partsFound == 0)
+                if (isNetTcp == 0)
                 {
                     pipeBind = new NetNamedPipeBinding();
                     // this allows unmanaged addresses to  be pass
@@ -63,7 +63,7 @@ namespace bradeTra.Avx
    
                 }
                 else
-                if (partsFound == 1)
+                if (isNetTcp == 1)
                 {
                     tcpBind = new NetTcpBinding(SecurityMode.Transport);
                     tcpBind.Security.Transport.ProtectionLevel = ProtectionLevel.EncryptAndSign;
